@@ -102,7 +102,7 @@ Partial Class ButtonTemplate
 
     End Sub
 
-    Private WithEvents btModele As Button
+    Private WithEvents btModele As System.Windows.Forms.Button
     Private WithEvents cmsMenu As ContextMenuStrip
     Private WithEvents tsmiCharger As ToolStripMenuItem
     Private WithEvents tsmiSauvegarder As ToolStripMenuItem

@@ -1,5 +1,4 @@
 Imports System.Net
-Imports System.Windows.Forms
 Imports System.Drawing
 Imports System.Drawing.Text
 

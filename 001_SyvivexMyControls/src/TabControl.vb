@@ -112,6 +112,8 @@ Public Class TabControl
 
     Public Sub New()
         MyBase.New()
+        ' Without UserPaint the base control draws its own tabs and OnPaint is never called.
+        SetStyle(ControlStyles.UserPaint, True)
         MyBase.DoubleBuffered = False
         _ArrondiOnglet = 20
         _EspacementOnglet = 10
