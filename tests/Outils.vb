@@ -132,6 +132,7 @@ Public Class Afficheur : Implements IDisposable
     ''' Attend le client (en traitant les messages de l'interface si demandé).
     ''' </summary>
     Public Function Accepter(Optional Interface_ As Boolean = False) As TcpClient
+        If _Client IsNot Nothing Then Return _Client
         Dim Tache = _Ecoute.AcceptTcpClientAsync
         If Interface_ Then Attendre(Function() Tache.IsCompleted) Else Tache.Wait(10000)
         If Not Tache.IsCompleted Then Throw New TimeoutException("aucun client")
