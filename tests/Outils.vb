@@ -93,12 +93,16 @@ Public Module Outils
         End Try
     End Function
 
+    ''' <summary>
+    ''' Champ privé, ou champ WithEvents (que VB range sous "_" &amp; Nom).
+    ''' </summary>
     Public Function Champ(Objet As Object, Nom As String) As Object
         Dim Type As Type = Objet.GetType
-        While Type.GetField(Nom, BindingFlags.Instance Or BindingFlags.NonPublic) Is Nothing
+        Do
+            Dim Info = If(Type.GetField(Nom, BindingFlags.Instance Or BindingFlags.NonPublic), Type.GetField("_" & Nom, BindingFlags.Instance Or BindingFlags.NonPublic))
+            If Info IsNot Nothing Then Return Info.GetValue(Objet)
             Type = Type.BaseType
-        End While
-        Return Type.GetField(Nom, BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(Objet)
+        Loop
     End Function
 
     Public Function NouveauRepertoire() As String

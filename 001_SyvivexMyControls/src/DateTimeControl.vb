@@ -21,7 +21,7 @@ Public Class DateTimeControl : Inherits DomainUpDown
         _Valeur = DateTime.Now
         _Index = 0
         _ResetNombreSaisie = False
-        Format = "dd / MM / yyyy    hh : mm : ss . fff"
+        Format = "dd / MM / yyyy    HH : mm : ss . fff"
     End Sub
 #End Region
 

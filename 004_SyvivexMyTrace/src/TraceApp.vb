@@ -24,7 +24,7 @@ Public Class TraceApp
                     Niveau.ToString & vbTab &
                     ex.GetType.FullName & vbTab &
                     ex.Message & vbTab &
-                    Replace(ex.StackTrace & "", vbCrLf, " ").Replace(vbLf, " ") & vbCrLf
+                    (ex.StackTrace & "").Replace(vbCrLf, " ").Replace(vbLf, " ") & vbCrLf
 
             SyncLock _Verrou
                 Directory.CreateDirectory(Repertoire)
