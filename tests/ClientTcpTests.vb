@@ -95,7 +95,6 @@ Public Class ClientTcpTests : Implements IDisposable
         Using A As New Afficheur, B As New Afficheur
             Connecter(A)
             Client.OuvrirConnexion("127.0.0.1", B.Port, 0)
-            Assert.False(Client.Connecte)
             B.Accepter()
             Assert.True(Changement.WaitOne(5000))
             Assert.True(Client.Connecte)

@@ -56,19 +56,34 @@ Public Module Outils
         Return True
     End Function
 
+    Private ReadOnly _Reponses As New List(Of System.Windows.Forms.Timer)
+
     ''' <summary>
-    ''' Agit sur la prochaine fenêtre modale de type T dès qu'elle s'ouvre.
+    ''' Agit sur la prochaine fenêtre de type T qui s'ouvre (pas une déjà ouverte).
     ''' </summary>
     Public Sub Repondre(Of T As Form)(Reponse As Action(Of T), Optional NomType As String = Nothing)
+        Dim Deja = Application.OpenForms.Cast(Of Form).ToList
         Dim Minuterie As New System.Windows.Forms.Timer With {.Interval = 50}
+        _Reponses.Add(Minuterie)
         AddHandler Minuterie.Tick, Sub()
-                                       Dim Fenetre = Application.OpenForms.OfType(Of T).FirstOrDefault(Function(F) F.Visible AndAlso (NomType Is Nothing OrElse F.GetType.Name = NomType))
+                                       Dim Fenetre = Application.OpenForms.OfType(Of T).FirstOrDefault(Function(F) F.Visible AndAlso Not Deja.Contains(F) AndAlso (NomType Is Nothing OrElse F.GetType.Name = NomType))
                                        If Fenetre IsNot Nothing Then
+                                           _Reponses.Remove(Minuterie)
                                            Minuterie.Dispose()
                                            Reponse(Fenetre)
                                        End If
                                    End Sub
         Minuterie.Start()
+    End Sub
+
+    ''' <summary>
+    ''' Abandonne les réponses qu'un test précédent n'a pas utilisées.
+    ''' </summary>
+    Public Sub OublierReponses()
+        For Each Minuterie In _Reponses
+            Minuterie.Dispose()
+        Next
+        _Reponses.Clear()
     End Sub
 
     ''' <summary>

@@ -16,7 +16,8 @@ Public Class RemoteDisplayMessageTests
         Parametres.Ecrire(New Parametres With {.Port = A.Port, .IdCourse = IdCourse,
                                                .RepertoireMessages = Repertoire,
                                                .FichierMessages = Path.Combine(Repertoire, "Messages.txt")})
-        ' Une fenêtre laissée ouverte par un test en échec est écartée.
+        ' Une fenêtre ou une réponse laissée par un test en échec est écartée.
+        OublierReponses()
         RemoteDisplayMessage.My.MyProject.Forms.FormMain = Nothing
         Dim F As FormMain = RemoteDisplayMessage.My.MyProject.Forms.FormMain
         F.Show()

@@ -11,7 +11,7 @@ Public Class Parametres
     Public Langue As String = "fr"
     Public IdCourse As Guid = Guid.Empty
     Public RepertoireMessages As String = Fichier.ObtenirRepertoireData()
-    Public FichierMessages As String = Fichier.ObtenirRepertoireData() & "\Messages.txt"
+    Public FichierMessages As String = RepertoireMessages & "\Messages.txt"
 
     Private Shared Function ObtenirFichier() As String
         Return Fichier.ObtenirRepertoireData() & "\Parametres.xml"
@@ -21,9 +21,10 @@ Public Class Parametres
     ''' Lit les paramètres enregistrés ; les valeurs par défaut si le fichier manque ou est illisible.
     ''' </summary>
     Public Shared Function Lire() As Parametres
+        Dim Chemin As String = ObtenirFichier()
         Try
-            If IO.File.Exists(ObtenirFichier) Then
-                Return CType(SerialiserXml.Lire(ObtenirFichier, GetType(Parametres)), Parametres)
+            If IO.File.Exists(Chemin) Then
+                Return CType(SerialiserXml.Lire(Chemin, GetType(Parametres)), Parametres)
             End If
         Catch ex As Exception
             TraceApp.Ecrire(TraceLevel.Warning, ex)
