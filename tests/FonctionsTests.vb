@@ -9,6 +9,7 @@ Public Class ConversionTests
     <InlineData(1, 2, 3, 4, "1:02:03.004")>
     <InlineData(0, 2, 5, 7, "2:05.007")>
     <InlineData(0, 0, 5, 7, "5.007")>
+    <InlineData(24, 5, 0, 0, "24:05:00.000")>
     Public Sub TimeSpanVersString_FormatAutomatique(H As Integer, M As Integer, S As Integer, Ms As Integer, Attendu As String)
         Assert.Equal(Attendu, Conversion.TimeSpanVersString(New TimeSpan(0, H, M, S, Ms)))
     End Sub
@@ -77,6 +78,9 @@ Public Class GpsTests
         Assert.Equal(123.25, GPS.ConvertirEnDegresDecimal("123,25"), 6)
         Assert.Equal(-45.5, GPS.ConvertirEnDegresDecimal("S 45 30"), 6)
         Assert.Equal(-45.5, GPS.ConvertirEnDegresDecimal("-45.5"), 6)
+        ' Le signe porte sur toute la valeur, minutes et secondes comprises.
+        Assert.Equal(-45.51, GPS.ConvertirEnDegresDecimal("-45 30 36"), 6)
+        Assert.Equal(-73.567306, GPS.ConvertirEnDegresDecimal("-73°34'2.3"""), 6)
         Assert.Equal(0, GPS.ConvertirEnDegresDecimal(""))
         Dim Point = GPS.ConvertirEnDegresDecimal("48.5N", "2.25W")
         Assert.Equal(48.5, Point.Latitude, 6)
@@ -115,6 +119,10 @@ Public Class FichierTests
         Fichier.EcrireTexte(Chemin, "Été ", Text.Encoding.UTF8)
         Fichier.EcrireTexte(Chemin, "hiver", Text.Encoding.UTF8)
         Assert.Equal("Été hiver", Fichier.LireTexte(Chemin, Text.Encoding.UTF8))
+        ' Un fichier existant sans préambule garde tous ses octets.
+        File.WriteAllText(Chemin, "ABCDEF" & vbLf, New Text.UTF8Encoding(False))
+        Fichier.EcrireTexte(Chemin, "GHI", Text.Encoding.UTF8)
+        Assert.Equal("ABCDEF" & vbLf & "GHI", File.ReadAllText(Chemin))
         Assert.Equal("", Fichier.LireTexte(Path.Combine(Repertoire, "absent.txt"), Text.Encoding.UTF8))
     End Sub
 

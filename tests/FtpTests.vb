@@ -136,6 +136,36 @@ Public Class FtpTests : Implements IClassFixture(Of ServeurFtp)
         Assert.False(F.ConnexionEnCours)
         Assert.False(Resultat.Wait(1000))
         Assert.False(File.Exists(Path.Combine(Serveur.Repertoire, "long.bin")))
+
+        ' Plusieurs fichiers : l'annulation pendant le premier arrête aussi les suivants.
+        Dim Sources = {"e1.bin", "e2.bin", "e3.bin"}.Select(Function(N) Fichier(N, 100000)).ToArray
+        Dim Distants = {"/e1.bin", "/e2.bin", "/e3.bin"}
+        For Each Envoi In {True, False}
+            Dim Annule = Client(), Premier As New ManualResetEventSlim
+            Annule.AfficherProgression = True
+            AddHandler Annule.TransfertProgression, Sub(P)
+                                                        If Not Premier.IsSet Then Premier.Set() : Thread.Sleep(300)
+                                                    End Sub
+            If Envoi Then Annule.EnvoyerFichiers(Sources, Distants) Else Annule.TelechargerFichiers(Distants, Sources)
+            Assert.True(Premier.Wait(20000))
+            Annule.FermerConnexion()
+            If Envoi Then
+                Assert.Equal({"e1.bin.tmp"}, Directory.GetFiles(Serveur.Repertoire, "e*").Select(Function(N) Path.GetFileName(N)))
+                For Each Source In Sources
+                    File.Copy(Source, Path.Combine(Serveur.Repertoire, Path.GetFileName(Source)))
+                Next
+            Else
+                Assert.Equal(100000, New FileInfo(Sources(2)).Length)
+            End If
+        Next
+
+        ' Un serveur muet : l'arrêt forcé du fil termine aussi la connexion.
+        Using Muet As New Afficheur
+            Dim Attente As New FTP("127.0.0.1", Muet.Port, "essai", "secret", 10, True)
+            Attente.TesterConnexion("/")
+            Attente.FermerConnexion()
+            Assert.False(Attente.ConnexionEnCours)
+        End Using
     End Sub
 
 End Class

@@ -125,8 +125,8 @@ Public Class Conversion
         'Format auto
         If Format = "" Then
             ' The hour form prints whole TotalHours, so days fold into hours: 1 h 2 min 3.004 s
-            ' gives "1:02:03.004". The branch is chosen on the Hours component, not on TotalHours.
-            If Temps.Hours <> 0 Then
+            ' gives "1:02:03.004", 1 day 5 min gives "24:05:00.000".
+            If Math.Truncate(Temps.TotalHours) <> 0 Then
                 Chaine = String.Format("{0}:{1:D2}:{2:D2}.{3:D3}",
                                        CInt(Math.Floor(Temps.TotalHours)),
                                        Temps.Minutes,

@@ -289,6 +289,7 @@ Public Class FTP
                     retour = ExecuterCommande(ftpRequest)
                     ReponseServeur.AppendLine("[" & retour & "] Rename > " & FichierTempKo)
                 End If
+                If _AnnulerTransfert Then Exit For
             Next
         Catch ex2 As Threading.ThreadAbortException
             ' An abort from FermerConnexion counts as a cancel, so no result is reported.
@@ -384,6 +385,7 @@ Public Class FTP
                 fs.Close()
                 ftpStream.Close()
                 ftpResponse.Close()
+                If _AnnulerTransfert Then Exit For
             Next
         Catch ex2 As Threading.ThreadAbortException
             _AnnulerTransfert = True
@@ -430,7 +432,8 @@ Public Class FTP
 
     ''' <summary>
     ''' Sets the cancel flag and waits up to 2 s for the worker to stop at its next chunk. If it
-    ''' has not stopped, it is aborted and then waited for without a time limit.
+    ''' has not stopped, it is aborted and then waited for without a time limit; the connection
+    ''' is then no longer in progress.
     ''' </summary>
     Public Sub FermerConnexion()
         If _MonThreadFtp IsNot Nothing Then
@@ -439,6 +442,7 @@ Public Class FTP
                 If _MonThreadFtp.Join(2000) = False Then
                     _MonThreadFtp.Abort()
                     _MonThreadFtp.Join()
+                    _ConnexionEnCours = False
                 End If
             End If
         End If

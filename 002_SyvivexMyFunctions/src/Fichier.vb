@@ -76,11 +76,11 @@ Public Class Fichier
                     FileAccess.Write, _
                     FileShare.Read)
 
-            SW = New StreamWriter(FileStr, Encodage)
-            ' Flushing while still at offset 0 makes the writer emit the encoding's preamble
-            ' there, if it has one. After the seek, the text goes to the end of the file.
-            SW.Flush()
+            ' The writer is made at the end of the file, so it emits the encoding's preamble
+            ' only into a new, empty file.
             FileStr.Seek(0, SeekOrigin.End)
+            SW = New StreamWriter(FileStr, Encodage)
+            SW.Flush()
 
             SW.Write(Texte)
 

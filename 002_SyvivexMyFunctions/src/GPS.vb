@@ -42,10 +42,11 @@ Public Class GPS
         'Extraction de la partie Degrés + Minutes + Secondes
         Dim Split() As String = Coordonnees.Split({"°"c, "'"c, """"c, " "c, "N"c, "S"c, "E"c, "W"c}, StringSplitOptions.RemoveEmptyEntries)
         Dim Depart As Integer
-        ' With a leading sign, hemisphere letters are not checked, and the sign stays in the
-        ' first token and is parsed with it.
+        ' With a leading sign, hemisphere letters are not checked, and a minus makes the whole
+        ' value negative, minutes and seconds included.
         If Coordonnees(0) = "+"c OrElse Coordonnees(0) = "-"c Then
             Depart = 1 'On a un caractère signe
+            Negatif = Coordonnees(0) = "-"c
         Else
             Depart = 0
             ' An "S" or "W" anywhere in the string makes the result negative.
@@ -76,7 +77,7 @@ Public Class GPS
                 Double.TryParse(Split(2), Globalization.NumberStyles.Float, Globalization.CultureInfo.InvariantCulture, Secondes) 'Décimale
         End Select
         ' 45°30'36" gives 45 + 30/60 + 36/3600 = 45.51.
-        DegMinSec = Degres + (Minutes / 60) + (Secondes / 3600)
+        DegMinSec = Math.Abs(Degres) + (Minutes / 60) + (Secondes / 3600)
         If Negatif Then DegMinSec = -DegMinSec
         Return DegMinSec
     End Function
