@@ -61,6 +61,11 @@ Public Class ControlesTests
                       Assert.Equal(Color.Red.ToArgb, Peindre(B).GetPixel(40, 15).ToArgb)
                       B.Arrondi = Syvivex.MyControls.Button.EnumArrondi.Aucun
                       Assert.Equal(255, Peindre(B).GetPixel(1, 1).A)
+                      ' Sans TextAlign donné, le texte est centré comme MiddleCenter l'annonce.
+                      B.Text = "X"
+                      Dim Image = Peindre(B)
+                      Dim Encre = Enumerable.Range(2, 76).SelectMany(Function(X) Enumerable.Range(2, 26).Where(Function(Y) Image.GetPixel(X, Y).R < 100).Select(Function(Y) New Point(X, Y))).ToArray
+                      Assert.True(Encre.Min(Function(P) P.X) > 20 AndAlso Encre.Min(Function(P) P.Y) > 5)
                   End Using
               End Sub)
     End Sub
@@ -102,11 +107,21 @@ Public Class ControlesTests
                               Clavier(Boite, Keys.Back)
                               Assert.Equal(New Byte() {&H37, 0, 0, 0}, Boite.Value)
 
+                              ' Copier et coller portent sur tout le texte, une seule fois.
+                              Clavier(Boite, Keys.Control Or Keys.C)
+                              Assert.Equal("37 00 00 00", Clipboard.GetText)
+                              Clipboard.SetText("AA BB CC DD")
+                              Clavier(Boite, Keys.Control Or Keys.V)
+                              Assert.Equal("AA BB CC DD", Boite.Text)
+                              Boite.Text = "37 00 00 00"
+
                               Boite.OctetsParLigne = 2
                               Assert.Equal("37 00" & vbNewLine & "00 00", Boite.Text)
                               Boite.ReadOnly = True
-                              Touche(Boite, "1"c)
+                              Assert.True(Clavier(Boite, Keys.D1).SuppressKeyPress AndAlso Touche(Boite, "1"c).Handled)
                               Assert.Equal(New Byte() {&H37, 0, 0, 0}, Boite.Value)
+                              Boite.Value = New Byte(15) {}
+                              Assert.Equal(8, Boite.Lines.Length)
                           End Sub)
     End Sub
 
@@ -123,6 +138,12 @@ Public Class ControlesTests
                       Assert.Equal("Red", Liste.Text)
                       Liste.Couleur = Color.Blue
                       Assert.Equal("Blue", Liste.Text)
+                      ' L'élément se peint : sa pastille a la couleur de l'élément.
+                      Dim Image As New Bitmap(100, 16)
+                      Using G = Graphics.FromImage(Image)
+                          Appeler(Liste, "OnDrawItem", New DrawItemEventArgs(G, Liste.Font, New Rectangle(0, 0, 100, 16), Liste.SelectedIndex, DrawItemState.None, Color.Black, Color.White))
+                      End Using
+                      Assert.Equal(Color.Blue.ToArgb, Image.GetPixel(16, 8).ToArgb)
                       Liste.CouleursAfficher = ColorComboBox.EnumCouleursCharger.CouleursVraie
                       Assert.Equal(216, Liste.Items.Count)
                   End Using
@@ -183,6 +204,20 @@ Public Class ControlesTests
                                  Touche(Controle, "9"c)
                                  Assert.Equal(9, Controle.Value.Hour)
                                  Assert.Equal(4, Changements)
+                                 ' Une touche qui n'est pas un chiffre est ignorée.
+                                 Assert.True(Touche(Controle, "!"c).Handled)
+                                 ' Un cran de molette, un pas.
+                                 For i = 1 To 2
+                                     Appeler(Controle, "OnMouseWheel", New MouseEventArgs(MouseButtons.None, 0, 1, 1, 120))
+                                 Next
+                                 Assert.Equal(11, Controle.Value.Hour)
+                                 ' Les millisecondes sont tronquées.
+                                 Controle.Format = "HH:mm:ss.fff"
+                                 Controle.Value = New Date(2024, 1, 2, 3, 4, 5).AddTicks(1236000)
+                                 Controle.UpButton()
+                                 Assert.Equal(124, Controle.Value.Millisecond)
+                                 Controle.ReadOnly = True
+                                 Assert.True(Clavier(Controle, Keys.D5).SuppressKeyPress AndAlso Touche(Controle, "5"c).Handled)
                              End Sub)
     End Sub
 
@@ -230,6 +265,12 @@ Public Class ControlesTests
                       Dim Attendues = FontFamily.Families.Where(Function(F) F.IsStyleAvailable(FontStyle.Regular)).Select(Function(F) F.Name).ToArray
                       Assert.Equal(Attendues, Liste.Items.Cast(Of String).ToArray)
                       Assert.Equal(0, Liste.SelectedIndex)
+                      ' L'élément se peint : le nom de la police s'écrit sur le fond blanc.
+                      Dim Image As New Bitmap(200, 20)
+                      Using G = Graphics.FromImage(Image)
+                          Appeler(Liste, "OnDrawItem", New DrawItemEventArgs(G, Liste.Font, New Rectangle(0, 0, 200, 20), 0, DrawItemState.None, Color.Black, Color.White))
+                      End Using
+                      Assert.Contains(Enumerable.Range(0, 200).Select(Function(X) Image.GetPixel(X, 10).R), Function(R) R < 100)
                   End Using
               End Sub)
     End Sub
@@ -237,8 +278,11 @@ Public Class ControlesTests
     <Fact>
     Public Sub GroupBox_ImageGriseQuandDesactive()
         SurUi(Sub()
-                  Using G As New Syvivex.MyControls.GroupBox With {.Size = New Size(100, 60), .Image = Rouge(16), .Text = "Titre"}
-                      Assert.Equal(Color.Red.ToArgb, Peindre(G).GetPixel(8, 8).ToArgb)
+                  Using G As New Syvivex.MyControls.GroupBox With {.Size = New Size(100, 60), .Image = Rouge(16), .Text = "Titre", .TextColor = Color.Red}
+                      Dim Image = Peindre(G)
+                      Assert.Equal(Color.Red.ToArgb, Image.GetPixel(8, 8).ToArgb)
+                      ' Le titre, à droite de l'image, prend TextColor.
+                      Assert.Contains(Enumerable.Range(G.Padding.Left + 3, 50).SelectMany(Function(X) Enumerable.Range(0, 16).Select(Function(Y) Image.GetPixel(X, Y))), Function(C) C.R > 200 AndAlso C.G < 100)
                       G.Enabled = False
                       Dim Gris = Peindre(G).GetPixel(8, 8)
                       Assert.Equal(Gris.R, Gris.G)
@@ -254,6 +298,8 @@ Public Class ControlesTests
     <Fact>
     Public Sub IpAddressControl_SaisieParChampEtBouclage()
         Dim Controle As New IpAddressControl
+        Dim Changements As Integer
+        AddHandler Controle.ValueChanged, Sub() Changements += 1
         SurFenetre(Controle, Sub()
                                  Controle.Value = Net.IPAddress.Parse("192.168.1.10")
                                  Assert.Equal("192 . 168 . 001 . 010", Controle.Text)
@@ -270,6 +316,15 @@ Public Class ControlesTests
                                  Controle.Value = Net.IPAddress.Parse("0.0.0.255")
                                  Controle.UpButton()
                                  Assert.Equal("0.0.0.0", Controle.Value.ToString)
+                                 ' Effacer un champ déjà à 0 ne change rien.
+                                 Clavier(Controle, Keys.Delete)
+                                 Assert.Equal(5, Changements)
+                                 For i = 1 To 2
+                                     Appeler(Controle, "OnMouseWheel", New MouseEventArgs(MouseButtons.None, 0, 1, 1, 120))
+                                 Next
+                                 Assert.Equal("0.0.0.2", Controle.Value.ToString)
+                                 Controle.ReadOnly = True
+                                 Assert.True(Clavier(Controle, Keys.D5).SuppressKeyPress AndAlso Touche(Controle, "5"c).Handled)
                              End Sub)
     End Sub
 
@@ -338,7 +393,7 @@ Public Class ControlesTests
 
     <Fact>
     Public Sub TabControl_PeintLesOngletsEtRefuseUnePageDesactivee()
-        Dim Onglets As New Syvivex.MyControls.TabControl With {.Size = New Size(300, 200)}
+        Dim Onglets As New Syvivex.MyControls.TabControl With {.Size = New Size(300, 200), .SizeMode = TabSizeMode.Fixed, .ItemSize = New Size(100, 21)}
         Onglets.TabPages.Add("Un")
         Onglets.TabPages.Add("Deux")
         Onglets.CouleursOngletsSelection.Add(Color.Red)
@@ -347,6 +402,10 @@ Public Class ControlesTests
                                 Dim Image = Peindre(Onglets)
                                 Dim Bas = Image.GetPixel(Onglet.X + Onglet.Width \ 2, Onglet.Bottom - 2)
                                 Assert.True(Bas.R > 200 AndAlso Bas.G < 100, Bas.ToString)
+                                ' L'onglet non choisi écrit aussi son titre.
+                                Dim Autre = Onglets.GetTabRect(1)
+                                Autre.Inflate(-4, -4)
+                                Assert.Contains(Enumerable.Range(Autre.X, Autre.Width).SelectMany(Function(X) Enumerable.Range(Autre.Y, Autre.Height).Select(Function(Y) Image.GetPixel(X, Y))), Function(C) C.R < 60)
 
                                 Onglets.TabPages(1).Enabled = False
                                 Onglets.SelectedIndex = 1
@@ -399,6 +458,17 @@ Public Class ControlesTests
                                  Assert.Equal("01 : 08 : 59 . 000", Controle.Text)
                                  Controle.Value = TimeSpan.FromSeconds(-5)
                                  Assert.Equal(TimeSpan.Zero, Controle.Value)
+                                 ' Un cran de molette, un pas (sur les secondes).
+                                 For i = 1 To 2
+                                     Appeler(Controle, "OnMouseWheel", New MouseEventArgs(MouseButtons.None, 0, 1, 1, 120))
+                                 Next
+                                 Assert.Equal(TimeSpan.FromSeconds(2), Controle.Value)
+                                 ' Les millisecondes sont tronquées.
+                                 Controle.Value = TimeSpan.FromTicks(11236000)
+                                 Controle.UpButton()
+                                 Assert.Equal(123, Controle.Value.Milliseconds)
+                                 Controle.ReadOnly = True
+                                 Assert.True(Clavier(Controle, Keys.D5).SuppressKeyPress AndAlso Touche(Controle, "5"c).Handled)
                              End Sub)
     End Sub
 
@@ -419,6 +489,9 @@ Public Class ControlesTests
                               Arbre.EmpecherSelectionNoeudParent = True
                               Arbre.SelectedNode = A
                               Assert.Equal("A1", Arbre.SelectedNode.Text)
+                              ' Remettre le mode referme toutes les branches.
+                              Arbre.DevelopperNoeudReduireAutresNoeuds = True
+                              Assert.False(A.IsExpanded)
                           End Sub)
     End Sub
 

@@ -124,6 +124,10 @@ Public Class DataGridViewTests
                       Grille.AjouterColonne(New Syvivex.MyControls.DataGridView.Colonne("Temps", DataGridViewContentAlignment.MiddleLeft, GetType(TimeSpan), "[hh:]mm:ss.fff"), "Temps")
                       Grille.Rows.Add(New TimeSpan(0, 0, 2, 5, 7))
                       Assert.Equal("02:05.007", Grille.Rows(0).Cells(0).FormattedValue)
+                      ' Une cellule liste s'édite : WinForms montre sa liste d'édition (Mono n'en passe aucune).
+                      Using Liste As New DataGridViewComboBoxEditingControl
+                          Appeler(Grille, "OnEditingControlShowing", New DataGridViewEditingControlShowingEventArgs(Liste, Grille.DefaultCellStyle))
+                      End Using
                   End Sub)
     End Sub
 
@@ -133,10 +137,12 @@ Public Class DataGridViewTests
         SurGrille(Sub(Grille)
                       Grille.AjouterColonne(New Syvivex.MyControls.DataGridView.Colonne("Nombre", DataGridViewContentAlignment.MiddleRight, GetType(Integer), "N0"), "Nombre")
                       Grille.AjouterColonne(New Syvivex.MyControls.DataGridView.Colonne("Temps", DataGridViewContentAlignment.MiddleLeft, GetType(TimeSpan), "mm:ss"), "Temps")
+                      Grille.AjouterColonne(New Syvivex.MyControls.DataGridView.Colonne("Libre"), "Libre")
                       Grille.ColonneLargeur(1, 55)
                       Grille.EcrireColonnes(Fichier)
                       Dim Lues = Grille.LireColonnes(Fichier)
-                      Assert.Equal({"Nombre", "Temps"}, Lues.Select(Function(C) C.Nom).ToArray)
+                      Assert.Equal({"Nombre", "Temps", "Libre"}, Lues.Select(Function(C) C.Nom).ToArray)
+                      Assert.Null(Lues(2).TypeValeur)
                       Assert.Equal(55, Lues(1).Largeur)
                       Assert.Equal(GetType(TimeSpan), Lues(1).TypeValeur)
                       Assert.Equal(DataGridViewContentAlignment.MiddleRight, Lues(0).Alignement)

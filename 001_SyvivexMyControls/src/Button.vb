@@ -211,6 +211,8 @@ Public Class Button : Inherits Windows.Forms.Button
       MyBase.DoubleBuffered = False
       ' Text too long for its rectangle is cut at a character boundary.
       _StringFormat.Trimming = StringTrimming.Character
+      ' Builds the string format for the default alignment, which the designer does not write.
+      TextAlign = MyBase.TextAlign
    End Sub
    Protected Overrides Sub OnPaint(ByVal e As PaintEventArgs)
       Dim Brosse As LinearGradientBrush = Nothing

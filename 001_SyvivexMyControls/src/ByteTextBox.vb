@@ -169,12 +169,13 @@ Public Class ByteTextBox : Inherits TextBox
          If _OctetsParLigne Then
             ' Line breaks replace the space after every OctetsParLigne-th byte, first at index 3N
             ' - 1. vbNewLine is two characters, so each replacement pushes later separators one
-            ' place right, hence the extra i += 1. With N = 2, "00 11 22 33 44" breaks at index 5,
-            ' then at 12.
-            For i As Integer = _OctetsParLigne * 3 - 1 To Txt.Length - 1 Step _OctetsParLigne * 3
+            ' place right, hence the extra 1, and the end is read again as the text grows. With
+            ' N = 2, "00 11 22 33 44" breaks at index 5, then at 12.
+            Dim i As Integer = _OctetsParLigne * 3 - 1
+            While i < Txt.Length
                Txt.Replace(" ", vbNewLine, i, 1)
-               i += 1
-            Next
+               i += _OctetsParLigne * 3 + 1
+            End While
          End If
          MyBase.Text = Txt.ToString
       Else
@@ -272,6 +273,12 @@ Public Class ByteTextBox : Inherits TextBox
                Text = Txt
             End If
          End If
+         ' Copy and paste act on the whole text here, so these keys go no further.
+         If e.KeyCode = Keys.C OrElse e.KeyCode = Keys.V Then
+            e.Handled = True
+            e.SuppressKeyPress = True
+            Return
+         End If
       End If
       If Not _LectureSeule Then
          If _TotalOctets Then
@@ -320,6 +327,10 @@ Public Class ByteTextBox : Inherits TextBox
             e.Handled = True
             e.SuppressKeyPress = True
          End If
+      Else
+         ' Read-only: every key is swallowed too.
+         e.Handled = True
+         e.SuppressKeyPress = True
       End If
       MyBase.OnKeyDown(e)
    End Sub
@@ -341,8 +352,8 @@ Public Class ByteTextBox : Inherits TextBox
             _ResetNombreSaisie = False
             CalculerValeur()
          End If
-         e.Handled = True
       End If
+      e.Handled = True
       MyBase.OnKeyPress(e)
    End Sub
 #End Region

@@ -5,7 +5,7 @@ Imports System.Drawing.Drawing2D
 ''' holds the ARGB value, and Couleur follows the Id of the selected item.
 ''' </summary>
 Public Class ColorComboBox
-    Inherits ComboBox
+    Inherits System.Windows.Forms.ComboBox
 
 #Region "Variables provées"
     ''' <summary>

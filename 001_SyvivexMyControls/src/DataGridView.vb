@@ -79,13 +79,13 @@ Public Class DataGridView
         End Property
         ''' <summary>
         ''' Written as the type's full name without assembly, e.g. GetType(Integer) gives
-        ''' System.Int32. Type.GetType returns Nothing for names it cannot resolve, which leaves
-        ''' TypeValeur Nothing.
+        ''' System.Int32, and left out when TypeValeur is Nothing. Type.GetType returns Nothing
+        ''' for names it cannot resolve, which leaves TypeValeur Nothing.
         ''' </summary>
         <Xml.Serialization.XmlElement("TypeValeur")>
         Public Property TypeValeurString As String
             Get
-                Return Me._TypeValeur.ToString
+                Return Me._TypeValeur?.ToString
             End Get
             Set(value As String)
                 Me._TypeValeur = Type.GetType(value)
@@ -308,7 +308,7 @@ Public Class DataGridView
     Protected Overrides Sub OnEditingControlShowing(e As DataGridViewEditingControlShowingEventArgs)
         MyBase.OnEditingControlShowing(e)
         If e.Control.GetType Is GetType(DataGridViewComboBoxEditingControl) Then
-            With CType(e.Control, ComboBox)
+            With CType(e.Control, System.Windows.Forms.ComboBox)
                 ' For list-only combos, F4 opens the drop-down, so one click both starts
                 ' editing and shows the list. SendKeys delivers the key to whichever control
                 ' has focus when it is processed.

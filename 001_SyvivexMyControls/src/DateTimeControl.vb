@@ -227,7 +227,7 @@ Public Class DateTimeControl : Inherits DomainUpDown
             ElseIf _FormatChamps(i).Format = "f"c Then
                 ' A tick is 100 ns, so Ticks Mod 10000000 is the fraction of a second. With size
                 ' 3: 1234567 / 10^4 = 123.4567, stored as 123.
-                _FormatChamps(i).Nombre = (_Valeur.TimeOfDay.Ticks Mod 10000000) / System.Math.Pow(10, 7 - _FormatChamps(i).Taille)
+                _FormatChamps(i).Nombre = (_Valeur.TimeOfDay.Ticks Mod 10000000) \ CInt(System.Math.Pow(10, 7 - _FormatChamps(i).Taille))
                 _FormatChamps(i).NombreMin = 0
                 ' Sizes 1 to 4 give a maximum of 9, 99, 999 or 9999.
                 _FormatChamps(i).NombreMax = 9999 \ CInt(System.Math.Pow(10, 4 - _FormatChamps(i).Taille))
@@ -348,7 +348,7 @@ Public Class DateTimeControl : Inherits DomainUpDown
             CalculerValeur()
         End If
         HideCaret(Controls(1).Handle)
-        MyBase.OnMouseWheel(e)
+        ' No MyBase call: the base would step the field again through UpButton and DownButton.
     End Sub
 
     Private Sub MouseMoveControl2(sender As Object, e As MouseEventArgs)
@@ -444,14 +444,18 @@ Public Class DateTimeControl : Inherits DomainUpDown
                 e.Handled = True
                 e.SuppressKeyPress = True
             End If
+        Else
+            ' Read-only: every key is consumed, so the base edit box never changes the text.
+            e.Handled = True
+            e.SuppressKeyPress = True
         End If
         MyBase.OnKeyDown(e)
     End Sub
 
     Protected Overrides Sub OnKeyPress(e As KeyPressEventArgs)
-        If Not _LectureSeule Then
-            Dim Nombre As Integer = Integer.Parse(e.KeyChar)
-
+        Dim Nombre As Integer
+        ' A character that is not a digit is swallowed without changing the field.
+        If Not _LectureSeule AndAlso Integer.TryParse(e.KeyChar, Nombre) Then
             Dim Champs As FormatChamps = _FormatChamps(_Index)
             ' Shifts the typed digit in and drops the leading one: month 01 then 2 gives 12, year
             ' 2024 then 5 gives 245.
@@ -464,8 +468,8 @@ Public Class DateTimeControl : Inherits DomainUpDown
             _ResetNombreSaisie = False
             Champs = Nothing
             CalculerValeur()
-            e.Handled = True
         End If
+        e.Handled = True
         MyBase.OnKeyPress(e)
     End Sub
 #End Region

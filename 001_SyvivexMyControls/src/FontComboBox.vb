@@ -5,7 +5,7 @@ Imports System.Drawing.Drawing2D
 ''' are drawn in the control's font when UtiliserPoliceControl is true.
 ''' </summary>
 Public Class FontComboBox
-    Inherits ComboBox
+    Inherits System.Windows.Forms.ComboBox
 
 #Region "Variables provées"
     Private _MenuDeroule As Boolean = False,

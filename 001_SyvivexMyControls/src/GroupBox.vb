@@ -155,7 +155,7 @@ Public Class GroupBox : Inherits Panel
                 FormatString.Trimming = StringTrimming.EllipsisCharacter
                 FormatString.FormatFlags = StringFormatFlags.NoWrap Or StringFormatFlags.LineLimit
 
-                DesignBrush = New SolidBrush(ForeColor)
+                DesignBrush = New SolidBrush(_TextColor)
                 e.Graphics.DrawString(_Text, _TextFont, DesignBrush, MesurePanneau, FormatString)
 
                 ' The line sits at half the title height.

@@ -138,7 +138,7 @@ Public Class IpAddressControl
 	'Calculer la valeur des Nombres
 	Private Sub CalculerValeur()
 
-		Dim TempValeur As Byte() = {0, 0, 0, 0}		'Réinitialise la valeur temporaire
+		Dim TempValeur As Byte() = _Valeur.Clone		'Copie de la valeur avant modification
 
 		'Recycle le nombre
 		If _Nombre < 0 Then
@@ -156,7 +156,7 @@ Public Class IpAddressControl
 		SelectionnerChamps()	'Sélectionne les champs éditable dans la zone de saisie
 
 		'Déclenche l'événement ValueChanged s'il y a eu un changement
-		If (Not (Object.Equals(_Valeur, TempValeur))) Then RaiseEvent ValueChanged(Me, New EventArgs())
+		If (Not (_Valeur.SequenceEqual(TempValeur))) Then RaiseEvent ValueChanged(Me, New EventArgs())
 
 	End Sub
 
@@ -246,7 +246,7 @@ Public Class IpAddressControl
 			CalculerValeur()
 		End If
 		API.HideCaret(Controls(1).Handle)              'Vire la caret suplémentaire qui pose problème
-		MyBase.OnMouseWheel(e)
+		' No MyBase call: the base would step the field again through UpButton and DownButton.
 	End Sub
 
 	''' <summary>
@@ -358,6 +358,10 @@ Public Class IpAddressControl
 
 			End If
 
+		Else
+			' Read-only: every key is consumed, so the base edit box never changes the text.
+			e.Handled = True
+			e.SuppressKeyPress = True
 		End If
 
 		MyBase.OnKeyDown(e)
@@ -385,9 +389,9 @@ Public Class IpAddressControl
 				CalculerValeur()
 
 			End If
-			e.Handled = True
 
 		End If
+		e.Handled = True
 
 		MyBase.OnKeyPress(e)
 

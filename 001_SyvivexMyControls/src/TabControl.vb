@@ -170,10 +170,10 @@ Public Class TabControl
             End If
             ' Text starts MARGE_IMAGE px after the image and ends half a rounding before the
             ' right edge, clear of the corner arc.
-            RectangleTexte = Rectangle.FromLTRB(RectangleImage.Right + MARGE_IMAGE, RectangleOnglet.Top, RectangleOnglet.Right - _ArrondiOnglet \ 2, RectangleOnglet.Height)
+            RectangleTexte = Rectangle.FromLTRB(RectangleImage.Right + MARGE_IMAGE, RectangleOnglet.Top, RectangleOnglet.Right - _ArrondiOnglet \ 2, RectangleOnglet.Bottom)
         Else
             RectangleImage = Rectangle.Empty
-            RectangleTexte = Rectangle.FromLTRB(RectangleOnglet.X + _ArrondiOnglet \ 2, RectangleOnglet.Top, RectangleOnglet.Right - _ArrondiOnglet \ 2, RectangleOnglet.Height)
+            RectangleTexte = Rectangle.FromLTRB(RectangleOnglet.X + _ArrondiOnglet \ 2, RectangleOnglet.Top, RectangleOnglet.Right - _ArrondiOnglet \ 2, RectangleOnglet.Bottom)
         End If
         ' Text is nudged 2 px down inside the tab.
         RectangleTexte.Offset(0, 2)

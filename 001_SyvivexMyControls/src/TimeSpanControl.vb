@@ -224,7 +224,7 @@ Public Class TimeSpanControl
 				End If
 			ElseIf (_FormatChamps(I).Format = "f"c) Then
 				'Fraction de seconde
-				_FormatChamps(I).Nombre = (_Valeur.Ticks Mod 10000000) / 10 ^ (7 - _FormatChamps(I).Taille)
+				_FormatChamps(I).Nombre = (_Valeur.Ticks Mod 10000000) \ CInt(10 ^ (7 - _FormatChamps(I).Taille))
 				_FormatChamps(I).NombreMin = 0
 				' The fraction is the ticks inside the current second (10,000,000 per second)
 				' scaled to Taille digits. For example, 1,234,567 ticks give 123 for three digits.
@@ -370,7 +370,7 @@ Public Class TimeSpanControl
 		End If
 
 		API.HideCaret(Controls(1).Handle)              'Vire la caret suplémentaire qui pose problème
-		MyBase.OnMouseWheel(e)
+		' No MyBase call: the base would step the field again through UpButton and DownButton.
 
 	End Sub
 
@@ -484,6 +484,10 @@ Public Class TimeSpanControl
 
 			End If
 
+		Else
+			' Read-only: every key is consumed, so the base edit box never changes the text.
+			e.Handled = True
+			e.SuppressKeyPress = True
 		End If
 
 		MyBase.OnKeyDown(e)
@@ -515,9 +519,9 @@ Public Class TimeSpanControl
 				CalculerValeur()
 
 			End If
-			e.Handled = True
 
 		End If
+		e.Handled = True
 
 		MyBase.OnKeyPress(e)
 

@@ -45,11 +45,12 @@ Public Class TreeView
             Return Me._DevelopperNoeudReduireAutresNoeuds
         End Get
         Set
-            ' Collapsing everything and clearing the selection starts the new mode from a tree
-            ' with no open branch.
+            ' Clearing the selection, then collapsing everything, starts the new mode from a tree
+            ' with no open branch (a selected child would otherwise hand the selection to its
+            ' parent, which OnBeforeSelect opens again).
             Me._DevelopperNoeudReduireAutresNoeuds = Value
-            MyBase.CollapseAll()
             MyBase.SelectedNode = Nothing
+            MyBase.CollapseAll()
         End Set
     End Property
 
