@@ -80,8 +80,6 @@ Public Class Fichier
             ' only into a new, empty file.
             FileStr.Seek(0, SeekOrigin.End)
             SW = New StreamWriter(FileStr, Encodage)
-            SW.Flush()
-
             SW.Write(Texte)
 
         Catch ex As Exception
