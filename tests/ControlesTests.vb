@@ -8,12 +8,13 @@ Imports Xunit
 Public Class ControlesTests
 
     ''' <summary>
-    ''' Peint le contrôle dans une image par ses propres OnPaintBackground et OnPaint.
+    ''' Peint le contrôle dans une image par ses propres OnPaintBackground et OnPaint, sur tout le
+    ''' contrôle ou sur la zone donnée.
     ''' </summary>
-    Private Shared Function Peindre(C As Control) As Bitmap
+    Private Shared Function Peindre(C As Control, Optional Zone As Rectangle = Nothing) As Bitmap
         Dim Image As New Bitmap(C.Width, C.Height)
         Using G As Graphics = Graphics.FromImage(Image)
-            Dim Args As New PaintEventArgs(G, New Rectangle(0, 0, C.Width, C.Height))
+            Dim Args As New PaintEventArgs(G, If(Zone.IsEmpty, New Rectangle(0, 0, C.Width, C.Height), Zone))
             Appeler(C, "OnPaintBackground", Args)
             Appeler(C, "OnPaint", Args)
         End Using
@@ -122,6 +123,9 @@ Public Class ControlesTests
                               Assert.Equal(New Byte() {&H37, 0, 0, 0}, Boite.Value)
                               Boite.Value = New Byte(15) {}
                               Assert.Equal(8, Boite.Lines.Length)
+                              ' Sans octet, Ctrl+C ne copie rien.
+                              Boite.Value = Nothing
+                              Assert.True(Clavier(Boite, Keys.Control Or Keys.C).Handled)
                           End Sub)
     End Sub
 
@@ -173,6 +177,10 @@ Public Class ControlesTests
                               Assert.True(Liste.TexteInformationAffiche)
                               Assert.Equal("Rechercher", Liste.Text)
                               Assert.Equal(Color.Gray, Liste.ForeColor)
+                              ' Un texte donné par le code remplace l'information.
+                              Liste.Text = "Réel"
+                              Assert.False(Liste.TexteInformationAffiche)
+                              Liste.Text = ""
 
                               Liste.ActiverTexteInformation = False
                               Liste.ChargerItems({"a", "b", "c"}, "b")
@@ -252,6 +260,17 @@ Public Class ControlesTests
                       Dim Image = Peindre(L)
                       Dim Encre = Enumerable.Range(0, 120).Where(Function(X) Enumerable.Range(0, 30).Any(Function(Y) Image.GetPixel(X, Y).R < 100)).ToArray
                       ' Aligné à droite, le texte n'occupe que la moitié droite.
+                      Assert.NotEmpty(Encre)
+                      Assert.True(Encre.Min > 60)
+
+                      ' Un repeint partiel (en bas à gauche) garde la mise en page et le dégradé de
+                      ' tout le contrôle.
+                      L.Couleur1 = Color.Red
+                      L.Couleur2 = Color.Blue
+                      L.AppliquerDegrade = True
+                      Image = Peindre(L, New Rectangle(0, 15, 60, 15))
+                      Assert.InRange(CInt(Image.GetPixel(2, 16).R), 80, 180)
+                      Encre = Enumerable.Range(0, 120).Where(Function(X) Enumerable.Range(0, 30).Select(Function(Y) Image.GetPixel(X, Y)).Any(Function(P) P.A > 100 AndAlso P.R < 100 AndAlso P.B < 100)).ToArray
                       Assert.NotEmpty(Encre)
                       Assert.True(Encre.Min > 60)
                   End Using
@@ -426,9 +445,23 @@ Public Class ControlesTests
                               Boite.ActiverSaisieNumerique = True
                               Assert.True(Touche(Boite, "a"c).Handled)
                               Assert.False(Touche(Boite, "7"c).Handled)
+                              Assert.False(Touche(Boite, ControlChars.Back).Handled)
                               Boite.ReadOnly = True
                               Assert.True(Clavier(Boite, Keys.Delete).SuppressKeyPress)
                           End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub TextBox_TexteInformationCedeAuTexteDonne()
+        SurUi(Sub()
+                  Using Boite As New Syvivex.MyControls.TextBox With {.TexteInformation = "Rechercher"}
+                      Boite.ActiverTexteInformation = True
+                      Assert.Equal("Rechercher", Boite.Text)
+                      Boite.Text = "Réel"
+                      Assert.False(Boite.TexteInformationAffiche)
+                      Assert.Equal(SystemColors.WindowText, Boite.ForeColor)
+                  End Using
+              End Sub)
     End Sub
 
     <Fact>

@@ -124,6 +124,11 @@ Public Class DataGridViewTests
                       Grille.AjouterColonne(New Syvivex.MyControls.DataGridView.Colonne("Temps", DataGridViewContentAlignment.MiddleLeft, GetType(TimeSpan), "[hh:]mm:ss.fff"), "Temps")
                       Grille.Rows.Add(New TimeSpan(0, 0, 2, 5, 7))
                       Assert.Equal("02:05.007", Grille.Rows(0).Cells(0).FormattedValue)
+                      ' Une cellule vide ou nulle reste vide.
+                      Grille.Rows.Add()
+                      Grille.Rows.Add(DBNull.Value)
+                      Assert.Equal("", Grille.Rows(1).Cells(0).FormattedValue)
+                      Assert.Equal("", Grille.Rows(2).Cells(0).FormattedValue)
                       ' Une cellule liste s'édite : WinForms montre sa liste d'édition (Mono n'en passe aucune).
                       Using Liste As New DataGridViewComboBoxEditingControl
                           Appeler(Grille, "OnEditingControlShowing", New DataGridViewEditingControlShowingEventArgs(Liste, Grille.DefaultCellStyle))

@@ -245,9 +245,10 @@ Public Class Button : Inherits Windows.Forms.Button
                Brush = New SolidBrush(ForeColor)
                e.Graphics.DrawString(Text, Font, Brush, RectangleTexte, _StringFormat)
             End If
-            ' Both brushes are created on every paint and released here.
+            ' Both brushes and the path are created on every paint and released here.
             If Brosse IsNot Nothing Then Brosse.Dispose()
             If Brush IsNot Nothing Then Brush.Dispose()
+            RectangleArrondi.Dispose()
          End If
       End If
    End Sub

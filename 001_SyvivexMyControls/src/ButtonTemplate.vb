@@ -36,7 +36,8 @@ Public Class ButtonTemplate
             End If
         End Set
     End Property
-    Private _RepertoireModele As String
+    ' An unset folder is the current folder for a new template.
+    Private _RepertoireModele As String = ""
 
     Public Property Image As Image
         Get
@@ -198,6 +199,8 @@ Public Overrides Property Text As String
 
             If tsmi Is tsmiNouveauModele Then
                 sNomModele = InputBox(_TexteMessageNouveauModele, _TexteNouveauModele, "My Template")
+                ' Cancel gives an empty string: nothing is saved.
+                If sNomModele = "" Then Exit Sub
                 sNomModele = VerifierNomFichier(sNomModele)
 
                 ' An empty name after cleanup gives the first unused default: "My Template", then
@@ -231,6 +234,7 @@ Public Overrides Property Text As String
                     File.Delete(sTemplate)
                 End If
             Catch ex As Exception
+                MessageBox.Show(ex.Message, _TexteSupprimerModele, MessageBoxButtons.OK, MessageBoxIcon.Error)
             End Try
 
             ' The menu is rebuilt whether or not the delete went through.

@@ -43,6 +43,7 @@ Public Class ByteTextBox : Inherits TextBox
             ' Existing bytes are kept up to the new length, and added bytes are zero.
             ReDim Preserve _Valeur(_TotalOctets - 1)
          End If
+         MesurerLargeurCaracteres()
          AfficherTexte()
       End Set
    End Property
@@ -63,6 +64,7 @@ Public Class ByteTextBox : Inherits TextBox
          _Valeur = value
          _Index = 0
          If _Valeur IsNot Nothing Then _TotalOctets = _Valeur.Length Else _TotalOctets = 0
+         MesurerLargeurCaracteres()
          AfficherTexte()
       End Set
    End Property
@@ -94,6 +96,7 @@ Public Class ByteTextBox : Inherits TextBox
             _Valeur = Nothing
             _TotalOctets = 0
          End If
+         MesurerLargeurCaracteres()
          AfficherTexte()
       End Set
    End Property
@@ -263,10 +266,12 @@ Public Class ByteTextBox : Inherits TextBox
    End Sub
    Protected Overrides Sub OnKeyDown(ByVal e As KeyEventArgs)
       If e.Control Then
-         If e.KeyCode = Keys.C Then
+         ' With no bytes there is nothing to copy: SetText refuses an empty string.
+         If e.KeyCode = Keys.C AndAlso Text <> "" Then
             Clipboard.SetText(Text, TextDataFormat.Text)
          ElseIf e.KeyCode = Keys.V AndAlso Not _LectureSeule AndAlso Clipboard.ContainsText(TextDataFormat.Text) Then
-            Dim Txt As String = Clipboard.GetText(TextDataFormat.Text)
+            ' Line breaks, as a copy with OctetsParLigne holds them, separate bytes like spaces.
+            Dim Txt As String = Clipboard.GetText(TextDataFormat.Text).Replace(vbNewLine, " ")
             ' Paste is accepted only with as many tokens as the current length, so it never
             ' resizes the array.
             If _Valeur IsNot Nothing AndAlso Txt.Split(New Char() {"-"c, " "c}).Length = _Valeur.Length Then

@@ -174,6 +174,7 @@ Public Class ColorComboBox
                 rectCouleur = New Rectangle(e.Bounds.Left + 2, e.Bounds.Top + 2, LARGEUR_COULEUR, e.Bounds.Height - 4)
                 e.Graphics.FillRectangle(colorDrawBrush, rectCouleur)
                 e.Graphics.DrawRectangle(Pens.Black, rectCouleur)
+                colorDrawBrush.Dispose()
                 colorDrawBrush = New SolidBrush(e.ForeColor)
 
                 rectCouleur = New Rectangle(rectCouleur.Right + 2, e.Bounds.Top, e.Bounds.Width - rectCouleur.Width - 2, e.Bounds.Height)

@@ -41,7 +41,7 @@ Public Class ComboBox
     End Property
 
     ''' <summary>
-    ''' Each hint setter reapplies the hint straight away. Nothing changes unless the style is
+    ''' Each hint setter reapplies the hint straight away. No hint is shown unless the style is
     ''' DropDown.
     ''' </summary>
     Public Property ActiverTexteInformation() As Boolean
@@ -106,8 +106,9 @@ Public Class ComboBox
     End Sub
 
     ''' <summary>
-    ''' Acts only when the hint is enabled and the style is DropDown. Unfocused: shows the hint if
-    ''' Text is empty and the hint is not. Focused: removes the hint and restores CouleurTexte.
+    ''' Acts when the hint is enabled and the style is DropDown. Unfocused: shows the hint if Text
+    ''' is empty or already holds it, and the hint is not empty. Focused: removes the hint and
+    ''' restores CouleurTexte. Otherwise it only removes a hint still shown.
     ''' </summary>
     Private Sub AfficherTexteInformation()
         ' Suppresses TextChanged so handlers never see the hint being written into or cleared from
@@ -116,7 +117,7 @@ Public Class ComboBox
         If _ActiverTexteInformation = True AndAlso Me.DropDownStyle = ComboBoxStyle.DropDown Then
             If Me.Focused = False Then
                 'Pas sous contrôle, pas saisie.
-                If _TexteInformationAffiche = False AndAlso Me.Text = "" AndAlso _TexteInformation <> "" Then
+                If (_TexteInformationAffiche = True OrElse Me.Text = "") AndAlso _TexteInformation <> "" Then
                     _TexteInformationAffiche = True
                     Me.Text = _TexteInformation
                     Me.ForeColor = _CouleurTexteInformation
@@ -132,6 +133,10 @@ Public Class ComboBox
                 ' selected when focus arrives.
                 Me.SelectAll()
             End If
+        ElseIf _TexteInformationAffiche = True Then
+            _TexteInformationAffiche = False
+            Me.Text = ""
+            Me.ForeColor = _CouleurTexte
         End If
         _AutoriserOnTextChanged = True
     End Sub
@@ -152,6 +157,11 @@ Public Class ComboBox
     ''' </summary>
     Protected Overrides Sub OnTextChanged(ByVal e As System.EventArgs)
         If _AutoriserOnTextChanged = True Then
+            ' Text set by code replaces a shown hint, so focusing the box keeps it.
+            If _TexteInformationAffiche = True Then
+                _TexteInformationAffiche = False
+                Me.ForeColor = _CouleurTexte
+            End If
             MyBase.OnTextChanged(e)
         End If
     End Sub

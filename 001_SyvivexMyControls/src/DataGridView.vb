@@ -248,14 +248,16 @@ Public Class DataGridView
 
     ''' <summary>
     ''' The base runs first, so a CellFormatting handler that sets FormattingApplied keeps
-    ''' priority. TimeSpan columns are formatted here only otherwise, using the column's format
-    ''' string. ColumnIndex -1 is the row header.
+    ''' priority. TimeSpan values of TimeSpan columns are formatted here only otherwise, using the
+    ''' column's format string; an empty or database-null cell stays blank. ColumnIndex -1 is
+    ''' the row header.
     ''' </summary>
     Protected Overrides Sub OnCellFormatting(e As DataGridViewCellFormattingEventArgs)
         MyBase.OnCellFormatting(e)
         If e.FormattingApplied = False AndAlso
             e.ColumnIndex <> -1 AndAlso
-            Me.Columns(e.ColumnIndex).ValueType Is GetType(TimeSpan) Then
+            Me.Columns(e.ColumnIndex).ValueType Is GetType(TimeSpan) AndAlso
+            TypeOf e.Value Is TimeSpan Then
             e.Value = MyFunctions.Conversion.TimeSpanVersString(CType(e.Value, TimeSpan), e.CellStyle.Format)
             e.FormattingApplied = True
         End If
@@ -544,8 +546,9 @@ Public Class DataGridView
         Dim IndexLignes As New List(Of Integer)
 
         For Ligne = 0 To Me.SelectedRows.Count - 1
-            ' Skips the trailing new row that is shown when AllowUserToAddRows is True.
-            If Me.SelectedRows(Ligne).Index <> Me.RowCount - 1 OrElse Me.AllowUserToAddRows = False Then
+            ' Skips the trailing new row, which is shown only when AllowUserToAddRows is True and
+            ' the grid is not read-only.
+            If Not Me.SelectedRows(Ligne).IsNewRow Then
                 IndexLignes.Add(Me.SelectedRows(Ligne).Index)
             End If
         Next

@@ -110,6 +110,7 @@ Public Class FontComboBox
                     zfont = New Font(Me.Font.Name, Me.Font.Size, FontStyle.Regular)
                 End If
                 textHeight = e.Graphics.MeasureString(nomPolice, zfont).Height
+                zfont.Dispose()
                 If Not _UtiliserPoliceControl Then
                     ' The size is scaled so the text fills the item height. For example, size
                     ' 9, a 15-pixel item and a measured height of 18 give 9 x 15 / 18 = 7.5

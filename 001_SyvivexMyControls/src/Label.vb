@@ -153,9 +153,9 @@ Public Class Label
         If ClientRectangle.Width <= 1 OrElse ClientRectangle.Height <= 1 Then Exit Sub
 
         If _AppliquerDegrade = True Then
-            ' The brush spans e.ClipRectangle, so the gradient runs across the invalidated area
-            ' only. When AppliquerDegrade is False, nothing fills the background here.
-            DegradeLabel = New LinearGradientBrush(e.ClipRectangle, _Couleur1, _Couleur2, _Degrade)
+            ' The brush spans the whole client area, so a partial repaint continues the same
+            ' gradient. When AppliquerDegrade is False, nothing fills the background here.
+            DegradeLabel = New LinearGradientBrush(ClientRectangle, _Couleur1, _Couleur2, _Degrade)
             e.Graphics.FillRectangle(DegradeLabel, e.ClipRectangle)
         End If
 
@@ -164,10 +164,10 @@ Public Class Label
             ' after it with no gap. For example, a 100-wide area with a 16-wide image gives text X
             ' = 16 and width 84.
             RectangleImage = New Rectangle(0, 0, Image.Width, Image.Height)
-            RectangleTexte = New Rectangle(Me.Image.Width, 0, e.ClipRectangle.Width - Me.Image.Width, e.ClipRectangle.Height)
+            RectangleTexte = New Rectangle(Me.Image.Width, 0, ClientRectangle.Width - Me.Image.Width, ClientRectangle.Height)
         Else
             RectangleImage = Rectangle.Empty
-            RectangleTexte = e.ClipRectangle
+            RectangleTexte = ClientRectangle
         End If
 
         FormatLabel = New StringFormat()
@@ -194,7 +194,7 @@ Public Class Label
                 If Me.TextAlign = ContentAlignment.TopCenter Then
                     ' With area 100, image 16 and text 44, the block moves right by (100 - 16 -
                     ' 44) \ 2 = 20.
-                    Decalage = (e.ClipRectangle.Width - RectangleImage.Width - RectangleTexte.Width) \ 2
+                    Decalage = (ClientRectangle.Width - RectangleImage.Width - RectangleTexte.Width) \ 2
                     If Decalage > 0 Then
                         RectangleImage.X += Decalage
                         RectangleTexte.X += Decalage
@@ -204,7 +204,7 @@ Public Class Label
                 Else
                     If Me.TextAlign = ContentAlignment.TopRight Then
                         ' With the same sizes, the block moves right by 100 - 16 - 44 = 40.
-                        Decalage = e.ClipRectangle.Width - RectangleImage.Width - RectangleTexte.Width
+                        Decalage = ClientRectangle.Width - RectangleImage.Width - RectangleTexte.Width
                         If Decalage > 0 Then
                             RectangleImage.X += Decalage
                             RectangleTexte.X += Decalage
@@ -225,7 +225,7 @@ Public Class Label
 
             Case ContentAlignment.MiddleLeft, ContentAlignment.MiddleCenter, ContentAlignment.MiddleRight
                 If Me.TextAlign = ContentAlignment.MiddleCenter Then
-                    Decalage = (e.ClipRectangle.Width - RectangleImage.Width - RectangleTexte.Width) \ 2
+                    Decalage = (ClientRectangle.Width - RectangleImage.Width - RectangleTexte.Width) \ 2
                     If Decalage > 0 Then
                         RectangleImage.X += Decalage
                         RectangleTexte.X += Decalage
@@ -234,7 +234,7 @@ Public Class Label
                     FormatLabel.LineAlignment = StringAlignment.Center
                 Else
                     If Me.TextAlign = ContentAlignment.MiddleRight Then
-                        Decalage = e.ClipRectangle.Width - RectangleImage.Width - RectangleTexte.Width
+                        Decalage = ClientRectangle.Width - RectangleImage.Width - RectangleTexte.Width
                         If Decalage > 0 Then
                             RectangleImage.X += Decalage
                             RectangleTexte.X += Decalage
@@ -247,18 +247,18 @@ Public Class Label
                     End If
                 End If
                 ' Image and text are centred on the area height independently of each other.
-                DecalageV = (e.ClipRectangle.Height - RectangleImage.Height) \ 2
+                DecalageV = (ClientRectangle.Height - RectangleImage.Height) \ 2
                 If DecalageV > 0 Then
                     RectangleImage.Y += DecalageV
                 End If
-                DecalageV = (e.ClipRectangle.Height - RectangleTexte.Height) \ 2
+                DecalageV = (ClientRectangle.Height - RectangleTexte.Height) \ 2
                 If DecalageV > 0 Then
                     RectangleTexte.Y += DecalageV
                 End If
 
             Case ContentAlignment.BottomLeft, ContentAlignment.BottomCenter, ContentAlignment.BottomRight
                 If Me.TextAlign = ContentAlignment.BottomCenter Then
-                    Decalage = (e.ClipRectangle.Width - RectangleImage.Width - RectangleTexte.Width) \ 2
+                    Decalage = (ClientRectangle.Width - RectangleImage.Width - RectangleTexte.Width) \ 2
                     If Decalage > 0 Then
                         RectangleImage.X += Decalage
                         RectangleTexte.X += Decalage
@@ -267,7 +267,7 @@ Public Class Label
                     FormatLabel.LineAlignment = StringAlignment.Far
                 Else
                     If Me.TextAlign = ContentAlignment.BottomRight Then
-                        Decalage = e.ClipRectangle.Width - RectangleImage.Width - RectangleTexte.Width
+                        Decalage = ClientRectangle.Width - RectangleImage.Width - RectangleTexte.Width
                         If Decalage > 0 Then
                             RectangleImage.X += Decalage
                             RectangleTexte.X += Decalage
@@ -282,11 +282,11 @@ Public Class Label
                 ' Both are pushed to the bottom edge, then the text is raised to the middle of the
                 ' image. With height 50, image 32 and text 16: image Y = 18, text Y = 34 - 8 = 26,
                 ' so both centres sit at 34.
-                DecalageV = e.ClipRectangle.Height - RectangleImage.Height
+                DecalageV = ClientRectangle.Height - RectangleImage.Height
                 If DecalageV > 0 Then
                     RectangleImage.Y += DecalageV
                 End If
-                DecalageV = e.ClipRectangle.Height - RectangleTexte.Height
+                DecalageV = ClientRectangle.Height - RectangleTexte.Height
                 If DecalageV > 0 Then
                     RectangleTexte.Y += DecalageV
                 End If

@@ -162,7 +162,7 @@ Public Class TabControl
             ImageW = RectangleOnglet.Width - _ArrondiOnglet
             ImageH = RectangleOnglet.Height - 8
             If ImageW > Image.Width AndAlso ImageH > Image.Height Then
-                RectangleImage = New Rectangle(RectangleOnglet.X + _ArrondiOnglet \ 2, (RectangleOnglet.Height - ImageH) \ 2, Image.Width, Image.Height)
+                RectangleImage = New Rectangle(RectangleOnglet.X + _ArrondiOnglet \ 2, (RectangleOnglet.Height - Image.Height) \ 2, Image.Width, Image.Height)
             ElseIf ImageW > ImageH Then
                 RectangleImage = New Rectangle(RectangleOnglet.X + _ArrondiOnglet \ 2, MARGE_IMAGE, ImageH, ImageH)
             Else
@@ -250,6 +250,7 @@ Public Class TabControl
             If RectangleImage <> Rectangle.Empty Then e.Graphics.DrawImage(Image, RectangleImage)
             If TabPages(Index).Text <> "" Then
                 ' Disabled pages draw their caption in GrayText instead of CouleurTexte.
+                Brosse.Dispose()
                 If TabPages(Index).Enabled Then Brosse = New SolidBrush(_CouleurTexte) Else Brosse = New SolidBrush(SystemColors.GrayText)
                 Format = New StringFormat()
                 Format.Alignment = StringAlignment.Near
@@ -258,12 +259,13 @@ Public Class TabControl
                 Format.FormatFlags = StringFormatFlags.LineLimit
                 e.Graphics.DrawString(TabPages(Index).Text, Font, Brosse, RectangleTexte, Format)
             End If
+            ' Each tab's GDI+ objects are released before the next tab makes its own.
+            Brosse.Dispose()
+            GraphicsPathOnglet.Dispose()
+            GraphicsPathOngletEntete.Dispose()
+            Gradient.Dispose()
+            If Format IsNot Nothing Then Format.Dispose()
         Next
-        Brosse.Dispose()
-        GraphicsPathOnglet.Dispose()
-        GraphicsPathOngletEntete.Dispose()
-        Gradient.Dispose()
-        If Format IsNot Nothing Then Format.Dispose()
     End Sub
 
     Protected Overrides Sub OnSelecting(ByVal e As System.Windows.Forms.TabControlCancelEventArgs)
@@ -272,13 +274,16 @@ Public Class TabControl
             e.Cancel = True
         Else
             ' A click inside GetTabRect but outside the rounded outline (the spacing gaps and
-            ' cut corners) is refused too.
+            ' cut corners) is refused too. A change by keyboard or code, with no mouse button
+            ' down, is not.
             Dim PositionCurseur As Point = PointToClient(Cursor.Position)
             For Index As Integer = 0 To TabCount - 1
-                If GetTabRect(Index).Contains(PositionCurseur) AndAlso ObtenirFormeOnglet(Index).IsVisible(PositionCurseur) = False Then
-                    e.Cancel = True
-                    Exit For
-                End If
+                Using FormeOnglet As GraphicsPath = ObtenirFormeOnglet(Index)
+                    If MouseButtons <> MouseButtons.None AndAlso GetTabRect(Index).Contains(PositionCurseur) AndAlso FormeOnglet.IsVisible(PositionCurseur) = False Then
+                        e.Cancel = True
+                        Exit For
+                    End If
+                End Using
             Next
         End If
         MyBase.OnSelecting(e)

@@ -117,15 +117,16 @@ Public Class TextBox
 
     ''' <summary>
     ''' Unfocused and empty: show the placeholder in its colour. Focused: remove it and restore
-    ''' CouleurTexte. Does nothing unless ActiverTexteInformation is set.
+    ''' CouleurTexte. Unless ActiverTexteInformation is set, it only removes a placeholder still
+    ''' shown.
     ''' </summary>
     Private Sub AfficherTexteInformation()
         _AutoriserOnTextChanged = False
         If _ActiverTexteInformation Then
             If Not Me.Focused Then
-                ' Shown only over empty text with a non-empty placeholder, and never applied
-                ' twice.
-                If Not _TexteInformationAffiche AndAlso MyBase.Text = "" AndAlso _TexteInformation <> "" Then
+                ' Shown only over empty text with a non-empty placeholder; a shown one is applied
+                ' again, so a new placeholder text or colour takes effect at once.
+                If (_TexteInformationAffiche OrElse MyBase.Text = "") AndAlso _TexteInformation <> "" Then
                     _TexteInformationAffiche = True
                     ' Text is not overridden, so while the placeholder is shown Text returns
                     ' it. Callers use TexteInformationAffiche to tell the difference.
@@ -142,11 +143,20 @@ Public Class TextBox
                 ' is selected again each time.
                 Me.SelectAll()
             End If
+        ElseIf _TexteInformationAffiche Then
+            _TexteInformationAffiche = False
+            MyBase.Text = ""
+            Me.ForeColor = _CouleurTexte
         End If
         _AutoriserOnTextChanged = True
     End Sub
 
     Protected Overrides Sub OnTextChanged(ByVal e As EventArgs)
+        ' Text set by code replaces a shown placeholder, so focusing the box keeps it.
+        If _AutoriserOnTextChanged AndAlso _TexteInformationAffiche Then
+            _TexteInformationAffiche = False
+            Me.ForeColor = _CouleurTexte
+        End If
         If _AutoriserOnTextChanged Then MyBase.OnTextChanged(e)
     End Sub
 
@@ -196,9 +206,9 @@ Public Class TextBox
 
     Protected Overrides Sub OnKeyPress(ByVal e As System.Windows.Forms.KeyPressEventArgs)
         If _ActiverSaisieNumerique Then
-            ' Every character outside 0-9 is discarded, control characters such as backspace
-            ' included. Pasted text is not filtered here.
-            If e.KeyChar < "0"c OrElse e.KeyChar > "9"c Then
+            ' Every character outside 0-9 is discarded, control characters included, except
+            ' backspace. Pasted text is not filtered here.
+            If (e.KeyChar < "0"c OrElse e.KeyChar > "9"c) AndAlso e.KeyChar <> ControlChars.Back Then
                 e.Handled = True
             End If
         End If

@@ -147,6 +147,12 @@ Public Class TreeView
         MyBase.OnMouseDown(e)
     End Sub
 
+    Protected Overrides Sub OnKeyDown(e As KeyEventArgs)
+        ' A key ends the last double click, so a keyboard toggle is never cancelled.
+        Me._DoubleClic = False
+        MyBase.OnKeyDown(e)
+    End Sub
+
     Protected Overrides Sub OnNodeMouseClick(e As TreeNodeMouseClickEventArgs)
         ' Right-clicking does not move the selection on its own; selecting here lets a context
         ' menu act on the clicked node.
