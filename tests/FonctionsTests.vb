@@ -173,11 +173,15 @@ Public Class EcranTests
                       Ecran.FormVisible(Screen.PrimaryScreen, F)
                       Assert.Equal(Zone.Location, F.Location)
 
-                      ' Le bord droit est ramené en réduisant la largeur, puis le centrage la garde.
+                      ' Le bord droit est ramené en déplaçant la fenêtre, qui garde sa taille, au
+                      ' centrage aussi.
                       F.Bounds = New Rectangle(Zone.Right - 300, Zone.Top, 400, 100)
+                      Ecran.FormVisible(Screen.PrimaryScreen, F)
+                      Assert.Equal(New Rectangle(Zone.Right - 400, Zone.Top, 400, 100), F.Bounds)
+                      F.Left = Zone.Right - 300
                       Ecran.FormVisible(Screen.PrimaryScreen, F, True)
-                      Assert.Equal(300, F.Width)
-                      Assert.Equal(Zone.Left + (Zone.Width - 300) \ 2, F.Left)
+                      Assert.Equal(400, F.Width)
+                      Assert.Equal(Zone.Left + (Zone.Width - 400) \ 2, F.Left)
                   End Using
               End Sub)
     End Sub

@@ -22,19 +22,22 @@ Public Class Ecran
             Position.Y = Ecran.WorkingArea.Y
         End If
 
-        ' To fit the right and bottom edges the form is shrunk, not moved, using the X and Y
-        ' clamped above. A working area of 0 to 1920 with X 1800 and width 400 gives width 120.
+        ' To fit the right and bottom edges the form is moved back, and shrunk only where it is
+        ' larger than the working area. A working area of 0 to 1920 with X 1800 and width 400
+        ' gives X 1520; with width 2000 it gives X 0 and width 1920.
         If Position.Right > Ecran.WorkingArea.Right Then
+            Position.X = Math.Max(Ecran.WorkingArea.X, Ecran.WorkingArea.Right - Position.Width)
             Position.Width = Ecran.WorkingArea.Right - Position.X
         End If
         If Position.Bottom > Ecran.WorkingArea.Bottom Then
+            Position.Y = Math.Max(Ecran.WorkingArea.Y, Ecran.WorkingArea.Bottom - Position.Height)
             Position.Height = Ecran.WorkingArea.Bottom - Position.Y
         End If
 
         'Centrage
         If Centrer Then
-            ' Centring keeps the size left by the shrink. With a 1920-wide area and an 800-wide
-            ' form, X is 560.
+            ' Centring keeps the size found above. With a 1920-wide area and an 800-wide form, X
+            ' is 560.
             Position.X = Ecran.WorkingArea.X + (Ecran.WorkingArea.Width - Position.Width) \ 2
             Position.Y = Ecran.WorkingArea.Y + (Ecran.WorkingArea.Height - Position.Height) \ 2
         End If
