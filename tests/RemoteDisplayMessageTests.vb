@@ -196,6 +196,13 @@ Public Class RemoteDisplayMessageTests
                       File.AppendAllText(Path.Combine(Repertoire, Course.ToString & "_YellowFlag.txt"), "10:05" & vbTab & "S3" & vbTab & "Jaune" & vbCrLf)
                       Assert.True(Attendre(Function() F.dgvHistoriqueTemps.RowCount = 2))
                       Assert.Equal("S3", F.dgvHistoriqueTemps.Rows(1).Cells(1).Value)
+
+                      ' Une course dont le journal n'existe pas encore est gardée et surveillée.
+                      Dim Nouvelle As Guid = Guid.NewGuid
+                      A.Envoyer("$5;" & Nouvelle.ToString & vbCrLf)
+                      Assert.True(Attendre(Function() F.dgvHistoriqueTemps.RowCount = 0))
+                      Assert.Equal(Nouvelle, F.MesParametres.IdCourse)
+                      Assert.Equal(Nouvelle.ToString & "*.txt", F.FileSystemWatcher.Filter)
                       Fermer(F)
                   End Sub)
         End Using

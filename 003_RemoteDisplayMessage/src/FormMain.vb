@@ -259,7 +259,8 @@ Public Class FormMain
 
     Private Sub ChangementCourse()
 
-        Me.AfficherHistoriques()
+        ' The race the display names is kept even before its logs exist in the folder.
+        Me.AfficherHistoriques(False)
 
         Me.ActiverEcouteFichier()
 
@@ -646,7 +647,7 @@ Public Class FormMain
 
     End Sub
 
-    Private Sub AfficherHistoriques()
+    Private Sub AfficherHistoriques(Optional RechercherDerniereCourse As Boolean = True)
 
         Dim Fichiers As String()
         Dim LastWriteTimeUtc As DateTime
@@ -662,9 +663,10 @@ Public Class FormMain
         FichierMessages = Me.MesParametres.RepertoireMessages + "\" + Me.MesParametres.IdCourse.ToString + "_" + NOM_FICHIER_MESSAGES + ".txt"
         FichierTemps = Me.MesParametres.RepertoireMessages + "\" + Me.MesParametres.IdCourse.ToString + "_" + NOM_FICHIER_DRAPEAU_JAUNE + ".txt"
 
-        ' The folder is searched only when it exists and neither file for the current race exists
-        ' there.
-        If System.IO.Directory.Exists(Me.MesParametres.RepertoireMessages) AndAlso
+        ' The folder is searched only when asked, when it exists and when neither file for the
+        ' current race exists there.
+        If RechercherDerniereCourse AndAlso
+           System.IO.Directory.Exists(Me.MesParametres.RepertoireMessages) AndAlso
            Not System.IO.File.Exists(FichierMessages) AndAlso
            Not System.IO.File.Exists(FichierTemps) Then
 
