@@ -148,7 +148,7 @@ Public Class Conversion
         Else
             'Variable
             Dim i As Integer
-            Dim n As Integer
+            Dim IndexDebutChaine As Integer
             Dim IndexDebutParametre As Integer
             Dim NbrCaractere As Integer
             Dim Valeur As Integer
@@ -160,7 +160,7 @@ Public Class Conversion
 
             'Initialisation
             IndexDebutParametre = -1
-            n = -1
+            IndexDebutChaine = -1
             NbrCaractere = 0
             Valeur = -1
             TypeParametre = ControlChars.NullChar
@@ -168,7 +168,7 @@ Public Class Conversion
 
             ' The loop bound is read only once, so each replacement must keep the length of sb.
             ' For a non-negative Temps it does, because the inserted value always has exactly
-            ' NbrCaractere digits. This also keeps the later indexes and n valid.
+            ' NbrCaractere digits. This also keeps the later indexes and IndexDebutChaine valid.
             For i = 0 To sb.Length - 1
                 FinParametre = False
 
@@ -246,22 +246,22 @@ Public Class Conversion
                         sb.Insert(IndexDebutParametre, Valeur.ToString("D" & NbrCaractere.ToString))
 
                         'Index de départ de la chaine de format
-                        If n = -1 AndAlso (Valeur <> 0 OrElse Not ParametreOptionnel OrElse TypeParametre = "s"c) Then
-                            n = IndexDebutParametre
+                        If IndexDebutChaine = -1 AndAlso (Valeur <> 0 OrElse Not ParametreOptionnel OrElse TypeParametre = "s"c) Then
+                            IndexDebutChaine = IndexDebutParametre
 
                             ' An optional or seconds element that starts the output loses its zero
-                            ' padding. With "[hh:]mm", 1 h writes "[01:" and n points past the
-                            ' leading "0", which gives "1:".
+                            ' padding. With "[hh:]mm", 1 h writes "[01:" and IndexDebutChaine points
+                            ' past the leading "0", which gives "1:".
                             If ParametreOptionnel OrElse TypeParametre = "s"c Then
                                 If NbrCaractere = 2 Then
                                     If Valeur < 10 Then
-                                        n += 1
+                                        IndexDebutChaine += 1
                                     End If
                                 ElseIf NbrCaractere = 3 Then
                                     If Valeur < 10 Then
-                                        n += 2
+                                        IndexDebutChaine += 2
                                     ElseIf Valeur < 100 Then
-                                        n += 1
+                                        IndexDebutChaine += 1
                                     End If
                                 End If
                             End If
@@ -280,8 +280,8 @@ Public Class Conversion
             Next i
 
             'Retrait des éléments vides
-            If n > 0 Then
-                sb.Remove(0, n)
+            If IndexDebutChaine > 0 Then
+                sb.Remove(0, IndexDebutChaine)
             End If
 
             'Retrait des éléments optionnels s'il ne sont pas valide et

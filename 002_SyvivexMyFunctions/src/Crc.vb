@@ -70,7 +70,7 @@ Public Class CRC
         Next i
 
         'Retourne le signe à UNSIGN et met sur 16 bit
-        Return (CInt(CRC) And &HFFFF)
+        Return CRC And &HFFFF
     End Function
 
     ''' <summary>
@@ -128,7 +128,7 @@ Public Class CRC
         Next i
 
         'Retourne le signe à UNSIGN et met sur 16 bit
-        Return (CInt(CRC) And &HFFFF)
+        Return CRC And &HFFFF
     End Function
 
 End Class

@@ -469,11 +469,10 @@ Public Class FTP
             Dim StreamServeur As System.IO.Stream = ftpResponse.GetResponseStream()
             NbLu = StreamServeur.Read(buffer, 0, buffer.Length)
             While NbLu <> 0
-                ReponseServeur = ReponseServeur.Append(System.Text.Encoding.Default.GetString(buffer, 0, NbLu))
+                ReponseServeur.Append(System.Text.Encoding.Default.GetString(buffer, 0, NbLu))
                 If _AnnulerTransfert Then Exit While
                 NbLu = StreamServeur.Read(buffer, 0, buffer.Length)
             End While
-            Dim retour As Integer = ftpResponse.StatusCode
             StreamServeur.Close()
             ftpResponse.Close()
         Catch ex As Exception

@@ -288,17 +288,17 @@ Public Class Fichier
     ''' <returns>Tableau de nom trié.</returns>
     Public Shared Function TrierFichiersParDateAcces(Fichiers() As String, TriAscendant As Boolean) As String()
         Dim i As Integer
-        Dim ArrayDateModificationFichier() As DateTime
+        Dim ArrayDateAccesFichier() As DateTime
 
         If Fichiers IsNot Nothing Then
             'Obtention des dates d'accès des fichiers
-            ReDim ArrayDateModificationFichier(Fichiers.Length - 1)
+            ReDim ArrayDateAccesFichier(Fichiers.Length - 1)
             For i = 0 To Fichiers.Length - 1
-                ArrayDateModificationFichier(i) = File.GetLastAccessTime(Fichiers(i))
+                ArrayDateAccesFichier(i) = File.GetLastAccessTime(Fichiers(i))
             Next
 
             'Trie
-            TrierDateFichier(Fichiers, ArrayDateModificationFichier)
+            TrierDateFichier(Fichiers, ArrayDateAccesFichier)
 
             If Not TriAscendant Then
                 'Du plus grand au plus petit
