@@ -35,7 +35,6 @@ Public Class Button : Inherits Windows.Forms.Button
    Private _Arrondi As EnumArrondi = EnumArrondi.Tous
    Private _StringFormat As New StringFormat()
    Private Const MARGE_IMAGE As Integer = 4
-   Private Const TAILLE_MAX_IMAGE As Integer = 32
 
    ''' <summary>
    ''' Corners combine with Or, and Tous is all four bits: 1 + 2 + 4 + 8 = 15.
@@ -253,19 +252,9 @@ Public Class Button : Inherits Windows.Forms.Button
       End If
    End Sub
    Private Function ObtenirRectangleArrondi() As Drawing2D.GraphicsPath
-      Dim X2 As Integer = ClientRectangle.X + ClientRectangle.Width
-      Dim Y2 As Integer = ClientRectangle.Y + ClientRectangle.Height
-      Dim X1 As Integer = ClientRectangle.X + _Rayon
-      Dim Y1 As Integer = ClientRectangle.Y + _Rayon
-      Dim X3 As Integer = ClientRectangle.X
-      Dim Y3 As Integer = ClientRectangle.Y
-      Dim X4 As Integer = ClientRectangle.X + _Rayon
-      Dim Y4 As Integer = ClientRectangle.Y + _Rayon
-      Dim TailleAngle As Integer = _Rayon * 2
-
       Dim Chemin As New Drawing2D.GraphicsPath
 
-      If (CInt(_Arrondi) And CInt(EnumArrondi.HautGauche)) = EnumArrondi.HautGauche Then
+      If (_Arrondi And EnumArrondi.HautGauche) = EnumArrondi.HautGauche Then
          ' Each arc is drawn in a box Rayon pixels wide, so the visible corner radius is half of
          ' Rayon: 15 gives a 7.5-pixel curve. Corners are traced clockwise from the top left, and
          ' the path joins each segment to the previous one.
@@ -276,7 +265,7 @@ Public Class Button : Inherits Windows.Forms.Button
          Chemin.AddLine(ClientRectangle.Left, ClientRectangle.Top, ClientRectangle.Right - 1 - _Rayon, ClientRectangle.Top)
       End If
 
-      If (CInt(_Arrondi) And CInt(EnumArrondi.HautDroite)) = EnumArrondi.HautDroite Then
+      If (_Arrondi And EnumArrondi.HautDroite) = EnumArrondi.HautDroite Then
          ' Right - 1 and Bottom - 1 keep the outline on the last visible pixel column and row, so
          ' the grey border is not clipped.
          Chemin.AddArc(ClientRectangle.Right - 1 - _Rayon, ClientRectangle.Top, _Rayon, _Rayon, 270, 90)
@@ -284,13 +273,13 @@ Public Class Button : Inherits Windows.Forms.Button
          Chemin.AddLine(ClientRectangle.Right - 1, ClientRectangle.Top, ClientRectangle.Right - 1, ClientRectangle.Bottom - 1 - _Rayon)
       End If
 
-      If (CInt(_Arrondi) And CInt(EnumArrondi.BasDroite)) = EnumArrondi.BasDroite Then
+      If (_Arrondi And EnumArrondi.BasDroite) = EnumArrondi.BasDroite Then
          Chemin.AddArc(ClientRectangle.Right - 1 - _Rayon, ClientRectangle.Bottom - 1 - _Rayon, _Rayon, _Rayon, 0, 90)
       Else
          Chemin.AddLine(ClientRectangle.Right - 1, ClientRectangle.Bottom - 1, ClientRectangle.Left + _Rayon, ClientRectangle.Bottom - 1)
       End If
 
-      If (CInt(_Arrondi) And CInt(EnumArrondi.BasGauche)) = EnumArrondi.BasGauche Then
+      If (_Arrondi And EnumArrondi.BasGauche) = EnumArrondi.BasGauche Then
          Chemin.AddArc(ClientRectangle.Left, ClientRectangle.Bottom - 1 - _Rayon, _Rayon, _Rayon, 90, 90)
       Else
          Chemin.AddLine(ClientRectangle.Left, ClientRectangle.Bottom - 1, ClientRectangle.Left, ClientRectangle.Top + _Rayon)

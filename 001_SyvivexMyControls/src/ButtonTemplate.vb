@@ -157,7 +157,7 @@ Public Overrides Property Text As String
         ' Walk back from the third-last item so the separator and the new-template item at the end
         ' are always kept, and removals do not shift items still to be visited.
         For i = cmsFichierModele.Items.Count - 3 To 0 Step -1
-            RemoveHandler cmsFichierModele.Items(i).Click, AddressOf tsmiNouveauModele_Click
+            RemoveHandler cmsFichierModele.Items(i).Click, AddressOf tsmiFichierModele_Click
             cmsFichierModele.Items.RemoveAt(i)
         Next
 
@@ -174,7 +174,7 @@ Public Overrides Property Text As String
 
             For i = 0 To sFiles.Length - 1
                 cmsFichierModele.Items.Insert(i, New ToolStripMenuItem(sFiles(i)))
-                AddHandler cmsFichierModele.Items(i).Click, AddressOf tsmiNouveauModele_Click
+                AddHandler cmsFichierModele.Items(i).Click, AddressOf tsmiFichierModele_Click
             Next
         End If
     End Sub
@@ -184,7 +184,7 @@ Public Overrides Property Text As String
         cmsMenu.Show(btModele, 0, Me.Height)
     End Sub
 
-    Private Sub tsmiNouveauModele_Click(sender As Object, e As EventArgs) Handles tsmiNouveauModele.Click
+    Private Sub tsmiFichierModele_Click(sender As Object, e As EventArgs) Handles tsmiNouveauModele.Click
         Dim tsmi As ToolStripMenuItem = CType(sender, ToolStripMenuItem)
         Dim sTemplate As String = Path.Combine(_RepertoireModele, tsmi.Text & ".xml")
         Dim sNomModele As String

@@ -171,13 +171,13 @@ Public Class ColorComboBox
                 colorDrawBrush = New SolidBrush(Color.FromArgb(ci.Id))
                 ' For example, a 15-pixel item gets a 28x11 swatch at Left+2, Top+2, and its
                 ' text starts at Left+32.
-                rectCouleur = New Rectangle(e.Bounds.Left + 2, e.Bounds.Top + 2, LARGEUR_COULEUR, e.Bounds.Height - 4)
+                rectCouleur = New Rectangle(e.Bounds.Left + MARGES, e.Bounds.Top + MARGES, LARGEUR_COULEUR, e.Bounds.Height - MARGES * 2)
                 e.Graphics.FillRectangle(colorDrawBrush, rectCouleur)
                 e.Graphics.DrawRectangle(Pens.Black, rectCouleur)
                 colorDrawBrush.Dispose()
                 colorDrawBrush = New SolidBrush(e.ForeColor)
 
-                rectCouleur = New Rectangle(rectCouleur.Right + 2, e.Bounds.Top, e.Bounds.Width - rectCouleur.Width - 2, e.Bounds.Height)
+                rectCouleur = New Rectangle(rectCouleur.Right + MARGES, e.Bounds.Top, e.Bounds.Width - rectCouleur.Width - MARGES, e.Bounds.Height)
                 colorFormat = New StringFormat()
                 colorFormat.Alignment = StringAlignment.Near
                 colorFormat.LineAlignment = StringAlignment.Center

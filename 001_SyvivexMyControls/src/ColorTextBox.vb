@@ -25,7 +25,7 @@ Public Class ColorTextBox
     Public Event ColorChanged(sender As Object, e As EventArgs)
 #End Region
 #Region "Proprietes publiques"
-    Public Property BorderStyle As BorderStyle
+    Public Shadows Property BorderStyle As BorderStyle
         Get
             Return _BorderStyle
         End Get
@@ -45,7 +45,7 @@ Public Class ColorTextBox
             If _Couleur <> value Then
                 _Couleur = value
                 ' Only R, G and B are shown, so alpha is lost. When the digits differ,
-                ' assigning them also runs txtCouleur_TextChanged. That rebuilds _Couleur as
+                ' assigning them also runs _txtCouleur_TextChanged. That rebuilds _Couleur as
                 ' opaque and raises ColorChanged before the event below.
                 _txtCouleur.Text = _Couleur.R.ToString("X2") & _Couleur.G.ToString("X2") & _Couleur.B.ToString("X2")
                 Invalidate()
@@ -108,10 +108,10 @@ Public Class ColorTextBox
     Protected Overrides Sub OnLayout(levent As LayoutEventArgs)
         ' For example, a 100x21 client area gives a 28x13 swatch at (4,4), with the text box
         ' starting at x=36 and centred vertically.
-        _RectCouleur = New Rectangle(4, 4, LARGEUR_COULEUR, ClientSize.Height - 8)
+        _RectCouleur = New Rectangle(MARGES, MARGES, LARGEUR_COULEUR, ClientSize.Height - MARGES * 2)
         If _txtCouleur IsNot Nothing Then
             _txtCouleur.Size = New Size(ClientSize.Width - _txtCouleur.Location.X, ClientSize.Height)
-            _txtCouleur.Location = New Point(_RectCouleur.Right + 4, (ClientSize.Height - _txtCouleur.Height) \ 2)
+            _txtCouleur.Location = New Point(_RectCouleur.Right + MARGES, (ClientSize.Height - _txtCouleur.Height) \ 2)
         End If
         MyBase.OnLayout(levent)
     End Sub
@@ -150,7 +150,7 @@ Public Class ColorTextBox
             _txtCouleur.Undo()
         End If
     End Sub
-    Private Sub txtCouleur_KeyPress(sender As Object, e As KeyPressEventArgs) Handles _txtCouleur.KeyPress
+    Private Sub _txtCouleur_KeyPress(sender As Object, e As KeyPressEventArgs) Handles _txtCouleur.KeyPress
         ' Converting to upper case first lets lowercase a-f through and stores them as
         ' capitals.
         e.KeyChar = Char.ToUpperInvariant(e.KeyChar)
@@ -158,7 +158,7 @@ Public Class ColorTextBox
             e.Handled = True
         End If
     End Sub
-    Private Sub txtCouleur_TextChanged(sender As Object, e As EventArgs) Handles _txtCouleur.TextChanged
+    Private Sub _txtCouleur_TextChanged(sender As Object, e As EventArgs) Handles _txtCouleur.TextChanged
         Dim iCouleur As Integer,
             R As Integer,
             G As Integer,

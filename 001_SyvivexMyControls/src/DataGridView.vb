@@ -471,10 +471,10 @@ Public Class DataGridView
         Else
             ' Removes only the first row whose Colonne has this name. Leaving at once also
             ' avoids indexing past the shrunk collection.
-            For Lignes = 0 To Me.Rows.Count - 1
-                If Me.Rows(Lignes).Tag IsNot Nothing AndAlso
-                   CType(Me.Rows(Lignes).Tag, DataGridView.Colonne).Nom = Nom Then
-                    Me.Rows.RemoveAt(Lignes)
+            For Ligne = 0 To Me.Rows.Count - 1
+                If Me.Rows(Ligne).Tag IsNot Nothing AndAlso
+                   CType(Me.Rows(Ligne).Tag, DataGridView.Colonne).Nom = Nom Then
+                    Me.Rows.RemoveAt(Ligne)
                     Exit Sub
                 End If
             Next
@@ -502,7 +502,7 @@ Public Class DataGridView
             Next
         End If
 
-        Return Colonnes.ToArray
+        Return Colonnes
 
     End Function
 

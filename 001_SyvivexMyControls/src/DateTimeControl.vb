@@ -351,7 +351,7 @@ Public Class DateTimeControl : Inherits DomainUpDown
         ' No MyBase call: the base would step the field again through UpButton and DownButton.
     End Sub
 
-    Private Sub MouseMoveControl2(sender As Object, e As MouseEventArgs)
+    Private Sub ZoneSaisie_MouseMove(sender As Object, e As MouseEventArgs)
         If MouseButtons <> Windows.Forms.MouseButtons.None Then
             SelectionnerChamps()
             HideCaret(Controls(1).Handle)
@@ -378,15 +378,15 @@ Public Class DateTimeControl : Inherits DomainUpDown
                 Index += 1
             End While
 
-            Dim ii As Integer = 0
+            Dim IndexChamp As Integer = 0
 
             ' Picks the first field ending at or after that character. The character right after a
             ' field still selects it, further into a separator selects the next field, and past
             ' the last field gives Count, which SelectionnerChamps wraps to the first.
-            While ii < _FormatChamps.Count AndAlso Index > _FormatChamps(ii).IndexDebut + _FormatChamps(ii).Taille
-                ii += 1
+            While IndexChamp < _FormatChamps.Count AndAlso Index > _FormatChamps(IndexChamp).IndexDebut + _FormatChamps(IndexChamp).Taille
+                IndexChamp += 1
             End While
-            _Index = ii
+            _Index = IndexChamp
 
             If OldIndex <> _Index Then
                 ' Typing restarts only when the click moves to another field.

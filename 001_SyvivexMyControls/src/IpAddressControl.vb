@@ -127,7 +127,7 @@ Public Class IpAddressControl
 
 		_LectureSeule = False		'Mode saisie par défaut
 
-		AddHandler Controls.Item(1).MouseMove, AddressOf MouseMoveControl2		'Car le DomainUpDown (Controls.Item(1)) catch les messages et les envoie au parent et non au contrôle (sender)
+		AddHandler Controls.Item(1).MouseMove, AddressOf ZoneSaisie_MouseMove		'Car le DomainUpDown (Controls.Item(1)) catch les messages et les envoie au parent et non au contrôle (sender)
 
 	End Sub
 
@@ -253,7 +253,7 @@ Public Class IpAddressControl
 	''' Mouse moves over the child at index 1 arrive here, not in OnMouseMove. While a button is
 	''' held, re-selecting the current field keeps a drag from selecting across fields.
 	''' </summary>
-	Private Sub MouseMoveControl2(sender As Object, e As MouseEventArgs)
+	Private Sub ZoneSaisie_MouseMove(sender As Object, e As MouseEventArgs)
 		'Sélection du champ où se trouve la caret
 		If (Not (MouseButtons = MouseButtons.None)) Then		        'Lorsqu'un bouton est appuyé sur la souris, => Sélection
 			SelectionnerChamps()
@@ -277,20 +277,20 @@ Public Class IpAddressControl
 
 		If Not (_LectureSeule) Then
 
-			Dim ID As Integer = 0	'Designe le caratère à qui l'on a cliqué
+			Dim IndiceCar As Integer = 0	'Designe le caratère à qui l'on a cliqué
 			Dim IndexMemoire As Integer = _Index
 
 			'Détermine le caractère où l'on a cliqué
-			While (ID < _LargeurCaracteres.Length AndAlso e.X > _LargeurCaracteres(ID))
+			While (IndiceCar < _LargeurCaracteres.Length AndAlso e.X > _LargeurCaracteres(IndiceCar))
 				' Stops at the first character whose right edge is at or past the click. A click
 				' beyond the text gives the text length.
-				ID += 1
+				IndiceCar += 1
 			End While
 			'Détermine le Nombre auquel appartient le caractère cliqué
 			Dim Indice As Integer = 0
 			' Field i owns characters up to i*6+3, its digits and the space after them. For
 			' example, a click on character 4, the first dot, selects field 1.
-			While Indice < 4 AndAlso ID > Indice * 6 + 3
+			While Indice < 4 AndAlso IndiceCar > Indice * 6 + 3
 				Indice += 1
 			End While
 			'Affecte l'Index sur le Nombre cliqué

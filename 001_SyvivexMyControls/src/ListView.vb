@@ -37,13 +37,13 @@ Public Class ListView
     Protected Overrides Sub OnMouseDown(e As MouseEventArgs)
 
         If Me.CheckBoxes Then
-            Dim Liste As ListViewItem = GetItemAt(e.X, e.Y)
-            If Liste IsNot Nothing Then
+            Dim Element As ListViewItem = GetItemAt(e.X, e.Y)
+            If Element IsNot Nothing Then
                 ' Only the label area toggles the box; clicks on the box itself are left to
                 ' the native control.
-                If Liste.GetBounds(ItemBoundsPortion.Label).Contains(e.Location) Then
+                If Element.GetBounds(ItemBoundsPortion.Label).Contains(e.Location) Then
                     'uniquement si on a cliqué sur la ligne
-                    Liste.Checked = Not Liste.Checked
+                    Element.Checked = Not Element.Checked
                 End If
             End If
         End If

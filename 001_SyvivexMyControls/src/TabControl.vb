@@ -160,7 +160,7 @@ Public Class TabControl
         ' smaller of those two sizes.
         If Image IsNot Nothing Then
             ImageW = RectangleOnglet.Width - _ArrondiOnglet
-            ImageH = RectangleOnglet.Height - 8
+            ImageH = RectangleOnglet.Height - MARGE_IMAGE * 2
             If ImageW > Image.Width AndAlso ImageH > Image.Height Then
                 RectangleImage = New Rectangle(RectangleOnglet.X + _ArrondiOnglet \ 2, (RectangleOnglet.Height - Image.Height) \ 2, Image.Width, Image.Height)
             ElseIf ImageW > ImageH Then

@@ -33,7 +33,7 @@ Public Class TextBox
     End Function
 
     <DllImport("user32.dll", EntryPoint:="PostMessageA")>
-    Private Shared Function PostMessageA(ByVal hWnd As IntPtr, ByVal nBar As Integer, ByVal wParam As Integer, ByVal lParam As Integer) As Boolean
+    Private Shared Function PostMessageA(ByVal hWnd As IntPtr, ByVal Msg As Integer, ByVal wParam As Integer, ByVal lParam As Integer) As Boolean
     End Function
 
     Public Property ActiverTexteInformation As Boolean

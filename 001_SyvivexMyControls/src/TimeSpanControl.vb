@@ -141,7 +141,7 @@ Public Class TimeSpanControl
 		' at 0 and m at 5 (2 characters each), s at 10 (2 characters) and f at 15 (3 characters).
 		Format = "hh : mm : ss . fff"
 
-		AddHandler Controls.Item(1).MouseMove, AddressOf MouseMoveControl2		'Car le DomainUpDown (Controls.Item(1)) catch les messages et les envoie au parent et non au contrôle (sender)
+		AddHandler Controls.Item(1).MouseMove, AddressOf ZoneSaisie_MouseMove		'Car le DomainUpDown (Controls.Item(1)) catch les messages et les envoie au parent et non au contrôle (sender)
 
 	End Sub
 
@@ -240,7 +240,7 @@ Public Class TimeSpanControl
 	Private Sub CalculerValeur()
 
 		Dim I As Integer
-		Dim NbMs As Integer
+		Dim NbTicks As Integer
 
 		' TimeSpan is a value type, so this is a real copy of the old value for the comparison at
 		' the end.
@@ -270,8 +270,8 @@ Public Class TimeSpanControl
 			ElseIf (_FormatChamps(I).Format = "f"c) Then
 				' Converts the field number back to ticks. For example, 123 with three digits
 				' gives 1,230,000 ticks, which is 0.123 s.
-				NbMs = _FormatChamps(I).Nombre * 10 ^ (7 - _FormatChamps(I).Taille)
-				_Valeur = _Valeur.Add(TimeSpan.FromTicks(NbMs - _Valeur.Ticks Mod 10000000))
+				NbTicks = _FormatChamps(I).Nombre * 10 ^ (7 - _FormatChamps(I).Taille)
+				_Valeur = _Valeur.Add(TimeSpan.FromTicks(NbTicks - _Valeur.Ticks Mod 10000000))
 			End If
 
 		Next
@@ -378,7 +378,7 @@ Public Class TimeSpanControl
 	''' Mouse moves over the child at index 1 arrive here, not in OnMouseMove. While a button is
 	''' held, re-selecting keeps a drag from selecting across fields.
 	''' </summary>
-	Private Sub MouseMoveControl2(sender As Object, e As MouseEventArgs)
+	Private Sub ZoneSaisie_MouseMove(sender As Object, e As MouseEventArgs)
 
 		'Sélection du champ où se trouve la caret
 		If (Not (MouseButtons = MouseButtons.None)) Then		        'Lorsqu'un bouton est appuyé sur la souris, => Sélection
