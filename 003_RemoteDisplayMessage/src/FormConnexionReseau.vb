@@ -21,7 +21,6 @@ Public Class FormConnexionReseau
         lblPort.Text = My.Resources.lang.Port & " :"
         btOK.Text = My.Resources.lang.OK
         btAnnuler.Text = My.Resources.lang.Annuler
-        Return
     End Sub
 
     Private Sub LireParametres()
@@ -31,15 +30,12 @@ Public Class FormConnexionReseau
         ipAdresseIp.Value = Net.IPAddress.Parse(monParam.AdresseIP)
         ' A port outside the designer range 1 to 65535 throws ArgumentOutOfRangeException.
         numPort.Value = monParam.Port
-        monParam = Nothing
-        Return
     End Sub
 
     Private Sub EcrireParametres()
         Dim monParam As Parametres = FormMain.MesParametres
         monParam.AdresseIP = ipAdresseIp.Value.ToString
         monParam.Port = CInt(numPort.Value)
-        Return
     End Sub
 
 #End Region
@@ -51,7 +47,6 @@ Public Class FormConnexionReseau
     ''' </summary>
     Private Sub btOK_Click(sender As Object, e As EventArgs) Handles btOK.Click
         EcrireParametres()
-        Return
     End Sub
 #End Region
 End Class

@@ -593,7 +593,7 @@ Public Class FormMain
     ''' <summary>
     ''' Sends "$5;CLEAR;n" + CR LF, where n is limited to 1 through 10 by numEffacerLigne.
     ''' </summary>
-    Private Sub btSupprimer_Click(sender As Object, e As EventArgs) Handles btEffacerLigne.Click
+    Private Sub btEffacerLigne_Click(sender As Object, e As EventArgs) Handles btEffacerLigne.Click
 
         'Envoyer la trame de message
         Me.MonClientTcp.EnvoyerDonnees("$" + CStr(EnumTypeTrameClient.Message) + ";CLEAR;" + CStr(Me.numEffacerLigne.Value) + vbCrLf)
@@ -740,7 +740,7 @@ Public Class FormMain
     ''' </summary>
     Private Sub AfficherHistoriquesMessages(Fichier As String)
 
-        Dim Fichiers As String()
+        Dim Lignes As String()
         Dim Index As Integer
 
         Try
@@ -750,16 +750,16 @@ Public Class FormMain
                 Me._FichierHistoriqueMessages = Fichier
                 Me.lblFichierHistoriqueMessages.Text = Fichier
 
-                Fichiers = MyFunctions.Fichier.LireTexte(Fichier, System.Text.Encoding.UTF8).Split(New String() {vbCrLf}, StringSplitOptions.RemoveEmptyEntries)
+                Lignes = MyFunctions.Fichier.LireTexte(Fichier, System.Text.Encoding.UTF8).Split(New String() {vbCrLf}, StringSplitOptions.RemoveEmptyEntries)
                 ' One grid row per line. A line without exactly three fields gets no values
                 ' written.
-                Me.dgvHistoriqueMessages.RowCount = Fichiers.Length
+                Me.dgvHistoriqueMessages.RowCount = Lignes.Length
 
                 Dim Ligne As String()
 
-                For Index = 0 To Fichiers.Length - 1
+                For Index = 0 To Lignes.Length - 1
 
-                    Ligne = Fichiers(Index).Split(vbTab)
+                    Ligne = Lignes(Index).Split(vbTab)
                     If Ligne.Length = 3 Then
 
                         Me.dgvHistoriqueMessages.Rows(Index).Cells(0).Value = Ligne(0)
@@ -795,7 +795,7 @@ Public Class FormMain
     ''' </summary>
     Private Sub AfficherHistoriquesTemps(Fichier As String)
 
-        Dim Fichiers As String()
+        Dim Lignes As String()
         Dim Index As Integer
 
         Try
@@ -805,14 +805,14 @@ Public Class FormMain
                 Me._FichierHistoriqueTemps = Fichier
                 Me.lblFichierHistoriqueTemps.Text = Fichier
 
-                Fichiers = MyFunctions.Fichier.LireTexte(Fichier, System.Text.Encoding.UTF8).Split(New String() {vbCrLf}, StringSplitOptions.RemoveEmptyEntries)
-                Me.dgvHistoriqueTemps.RowCount = Fichiers.Length
+                Lignes = MyFunctions.Fichier.LireTexte(Fichier, System.Text.Encoding.UTF8).Split(New String() {vbCrLf}, StringSplitOptions.RemoveEmptyEntries)
+                Me.dgvHistoriqueTemps.RowCount = Lignes.Length
 
                 Dim Ligne As String()
 
-                For Index = 0 To Fichiers.Length - 1
+                For Index = 0 To Lignes.Length - 1
 
-                    Ligne = Fichiers(Index).Split(vbTab)
+                    Ligne = Lignes(Index).Split(vbTab)
                     If Ligne.Length = 3 Then
 
                         Me.dgvHistoriqueTemps.Rows(Index).Cells(0).Value = Ligne(0)

@@ -17,7 +17,6 @@ Public Class FormMessagesEnregistres
         gbMessagesEnregistres.Text = My.Resources.lang.MessagesEnregistres
         btOK.Text = My.Resources.lang.OK
         btAnnuler.Text = My.Resources.lang.Annuler
-        Return
     End Sub
 
     ''' <summary>
@@ -28,7 +27,6 @@ Public Class FormMessagesEnregistres
         If IO.File.Exists(Fichier) Then
             txtMessages.Lines = IO.File.ReadAllLines(Fichier, System.Text.Encoding.UTF8)
         End If
-        Return
     End Sub
 
     Private Sub EcrireMessages()
@@ -37,7 +35,6 @@ Public Class FormMessagesEnregistres
         IO.File.WriteAllText(FormMain.MesParametres.FichierMessages,
                              String.Concat(Messages.Select(Function(Ligne) Ligne & vbCrLf)),
                              System.Text.Encoding.UTF8)
-        Return
     End Sub
 #End Region
 
@@ -47,7 +44,6 @@ Public Class FormMessagesEnregistres
     ''' </summary>
     Private Sub btOK_Click(sender As Object, e As EventArgs) Handles btOK.Click
         EcrireMessages()
-        Return
     End Sub
 #End Region
 End Class
